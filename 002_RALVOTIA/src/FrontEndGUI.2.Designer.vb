@@ -1,0 +1,56 @@
+Partial Class FrontEndGUI
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TextBoxTemplate As TextBox
+    Friend WithEvents Button1 As Button
+    Friend WithEvents Button2 As Button
+    Friend WithEvents Button3 As Button
+    Friend WithEvents GroupBox1 As GroupBox
+    Friend WithEvents OpenFileDialogBrowseForSource As OpenFileDialog
+    Friend WithEvents ButtonBrowse2Source As Button
+    Friend WithEvents CheckBoxLayerNewVPFreeze As CheckBox
+    Friend WithEvents CheckBoxLayerLock As CheckBox
+    Friend WithEvents CheckBoxLayerFrozen As CheckBox
+    Friend WithEvents CheckBoxLayerON As CheckBox
+    Friend WithEvents CheckBoxLayerPlot As CheckBox
+    Friend WithEvents CheckBoxLayerTransparancy As CheckBox
+    Friend WithEvents CheckBoxLineWeight As CheckBox
+    Friend WithEvents CheckBoxLayerLineType As CheckBox
+    Friend WithEvents CheckBoxLayerColour As CheckBox
+    Friend WithEvents CheckBoxLayerName As CheckBox
+    Friend WithEvents GroupBoxTemplate As GroupBox
+    Friend WithEvents RadioButtonCustom As RadioButton
+    Friend WithEvents RadioButtonQNEW As RadioButton
+    Friend WithEvents GroupBox3 As GroupBox
+    Friend WithEvents CheckBoxPurgeNonUniclass As CheckBox
+    Friend WithEvents CheckBoxLayerFilters As CheckBox
+    Friend WithEvents CheckBoxDeleteUnmatchedFilters As CheckBox
+    Friend WithEvents Button4 As Button
+    Friend WithEvents Button5 As Button
+    Friend WithEvents ButtonLightsCameraAction As Button
+    Friend WithEvents Button6 As Button
+    Friend WithEvents CheckBoxRenameByHandleMatch As CheckBox
+    Friend WithEvents CheckBoxRenameBasedOnObjectDefaults As CheckBox
+    Friend WithEvents CheckBoxAddMissingLayers As CheckBox
+    Friend WithEvents CheckBoxAddLayersNotLinkedObjectDefaults As CheckBox
+    Friend WithEvents CheckBoxUpdateObjectDefaults As CheckBox
+    Friend WithEvents CheckBoxChangeEntities As CheckBox
+    Friend WithEvents CheckBoxUpdateLayerMods As CheckBox
+    Friend WithEvents Button7 As Button
+    Friend WithEvents Button8 As Button
+    Friend WithEvents CheckBoxEnsureCompliance As CheckBox
+    Friend WithEvents GroupBox5 As GroupBox
+    Friend WithEvents CheckBoxUpdateLayerProperties As CheckBox
+    Friend WithEvents GroupBox6 As GroupBox
+    Friend WithEvents ButtonBrowseToSetReportFile As Button
+    Friend WithEvents TextBoxReportName As TextBox
+    Friend WithEvents SaveFileDialogReport As SaveFileDialog
+    Friend WithEvents TextBoxNotation As TextBox
+    Friend WithEvents CheckBoxMatchRenamedLayers As CheckBox
+    Friend WithEvents CheckBoxMatchNewLayers As CheckBox
+    Friend WithEvents CheckBoxGenerateReport As CheckBox
+    Friend WithEvents CheckBoxUpdateDrawing As CheckBox
+    Friend WithEvents RadioButtonTEXT As RadioButton
+    Friend WithEvents RadioButtonPDF As RadioButton
+    Friend WithEvents RadioButtonWord As RadioButton
+End Class
