@@ -193,10 +193,10 @@ Module PrirorexModule
         Dim idx As Integer = InStr(ProcessName, "_", CompareMethod.Text)
         Dim NamePart As String = Mid(ProcessName, idx + 1)
         Dim NotationPart As String = PrirorexUniclassConnect.GetUniclassNotification(OldLayerName, False)
-        Dim EdgePart As String = Left(ProcessName, idx).TrimStart("-").TrimEnd("_")
+        Dim EdgePart As String = Strings.Left(ProcessName, idx).TrimStart("-").TrimEnd("_")
         Dim newName As String = Nothing
 
-        Dim mbits() As String = NotationPart.Split("_", StringSplitOptions.None)
+        Dim mbits() As String = NotationPart.Split({"_"}, StringSplitOptions.None)
         Dim numbits As Integer = mbits.Length
         Dim lyrNotation As String = ""
         If numbits < 2 Or numbits > 5 Then Return New KeyValuePair(Of Boolean, String)(False, "Conversion Failure: Notation Too Long(" & numbits & ")")
@@ -206,7 +206,7 @@ Module PrirorexModule
         Next
 
         Dim testLayer As KeyValuePair(Of Boolean, String)
-        newName = Left(OldLayerName, 1).ToUpper + "-" + lyrNotation + "-" + EdgePart + "-" + NamePart
+        newName = Strings.Left(OldLayerName, 1).ToUpper + "-" + lyrNotation + "-" + EdgePart + "-" + NamePart
         testLayer = PrirorexUniclassConnect.LayerIsGG184(newName, False, True, True)
         If testLayer.Key Then Return New KeyValuePair(Of Boolean, String)(True, newName)
 
@@ -288,7 +288,7 @@ Module PrirorexModule
 
     End Function
     Function CalculateSYSATIXYears(pDb As Database) As Integer()
-        Dim UKIEresults() As String = My.Resources.SYSATIX_Layer_Handles.Split(Environment.NewLine, StringSplitOptions.None)
+        Dim UKIEresults() As String = My.Resources.SYSATIX_Layer_Handles.Split({Environment.NewLine}, StringSplitOptions.None)
         Dim fields() As String = UKIEresults(0).Split(",".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
         Dim count(fields.Length) As Integer
         Dim total As Integer = 0
@@ -325,7 +325,7 @@ Module PrirorexModule
         Dim aString() As String = Split(PassLine, ",")
         Dim sToCopy As String = Nothing
         For Each alpha As String In aString
-            If Left(alpha, 11) = "####LEGACY:" Then sToCopy = alpha
+            If Strings.Left(alpha, 11) = "####LEGACY:" Then sToCopy = alpha
         Next
         If Not IsNothing(sToCopy) AndAlso aString(LastColNumber) = "" Then aString(LastColNumber) = sToCopy
         CopyLegacy = Join(aString, ",")
@@ -345,7 +345,7 @@ Module PrirorexModule
         ElseIf PresentStart = Len(cArray) Then
             Return PassLine & ReplacementValue
         Else
-            Return Left(PassLine, PreviousStart - 1) & ReplacementValue & Mid(PassLine, PresentStart - 1)
+            Return Strings.Left(PassLine, PreviousStart - 1) & ReplacementValue & Mid(PassLine, PresentStart - 1)
         End If
     End Function
     Function FindLayerFilter(filter As LayerFilter, name As String) As LayerFilter
@@ -868,7 +868,7 @@ Module PrirorexModule
                 If LayerMappingTable(row, col) = LayerName Then
                     Matched = True
                     For CC As Integer = 1 To UBound(LayerMappingTable, 2)
-                        If Left(LayerMappingTable(row, CC), 11) = "####LEGACY:" Then
+                        If Strings.Left(LayerMappingTable(row, CC), 11) = "####LEGACY:" Then
                             Dim test As String = ForceStandardLayerName(GG184, Mid(LayerMappingTable(row, CC), 12) + "Legacy")
                             Return New KeyValuePair(Of String, String)(LayerName, test)
                         End If
@@ -1133,5 +1133,12 @@ Module PrirorexModule
         Return outList
     End Function
 
+
+    ''' <summary>
+    ''' The template that QNEW starts new drawings from, as AutoCAD's file preferences give it.
+    ''' </summary>
+    Function GetQNEWTemplate() As String
+        Return Core.Application.Preferences.Files.QNewTemplateFile
+    End Function
 
 End Module
