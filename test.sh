@@ -3,7 +3,7 @@
 # (a display is needed for the forms: run under Xvfb or set DISPLAY).
 set -uo pipefail
 cd "$(dirname "$0")"
-dotnet build UKIE.slnx -nologo -v q || exit 1
+dotnet build UKIE.slnx -nologo -v q -clp:ErrorsOnly || exit 1
 export MONO_IOMAP=all
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 mono "$runner" Tests/bin/Debug/net48/UKIE.Tests.dll -parallel none -noshadow "$@" | tee /tmp/ukie-tests.log
