@@ -479,7 +479,7 @@ Public Class FrontEndSignGUI
                     include = Mid(SignInfo.PartId, 3, 1) = DirectionalStyles(DirectionalStyles.FindIndex(Function(item As DirectionalStyle) item.Name = selectedDirectionalStyle)).Index
                 Else
                     'convert the schedule to a container name depending on shape selected
-                    ScheduleSearchCriteria = BaseDirectory.ToUpper & ("\BASE-" & Schedule & ".DWG").ToUpper
+                    ScheduleSearchCriteria = IO.Path.GetFullPath(BaseDirectory.ToUpper & ("\BASE-" & Schedule & ".DWG").ToUpper)
                     include = If(SignInfo.Container.toUpper = ScheduleSearchCriteria, True, False)
                 End If
             End If

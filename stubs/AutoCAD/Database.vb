@@ -427,7 +427,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             CloneSymbol(source.Db.LayerTable.Find(source.Layer), target.LayerTable, cloning)
             Dim copy = DirectCast(source.SaveState(), Entity)
             copy.HandleValue = 0 : copy.Db = Nothing : copy.OwnerHandle = 0
-            If TypeOf source Is DBText Then
+            If TypeOf source Is DBText AndAlso DirectCast(source, DBText).StyleHandle <> 0 Then
                 Dim style = source.Db.Lookup(DirectCast(source, DBText).StyleHandle)
                 DirectCast(copy, DBText).StyleHandle = CloneSymbol(DirectCast(style, SymbolTableRecord), target.TextStyleTable, DuplicateRecordCloning.Ignore).HandleValue
             End If
