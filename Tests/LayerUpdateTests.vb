@@ -7,6 +7,7 @@ Imports RALVOTIA
 Public Class LayerUpdateTests
     Private Function RunProcess(updateDrawing As Boolean, Optional format As Func(Of FrontEndGUI, RadioButton) = Nothing) As KeyValuePair(Of Autodesk.AutoCAD.ApplicationServices.Document, String)
         Dim doc = OpenExample("Drawing.dwg")
+        PrirorexUniclassConnect.LocalNBSTableLocation = IO.Path.Combine(IO.Path.GetTempPath(), "no-tables")
         Dim report = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".html")
         Using form As New FrontEndGUI
             form.Show()

@@ -192,6 +192,27 @@ Partial Public Class FrontEndGUI
 
     End Sub
 
+    Private Async Sub Button6_Click(sender As Object, e As EventArgs) Handles Button6.Click
+        Dim res As KeyValuePair(Of Boolean, String) = Await CheckNotification(TextBoxNotation.Text)
+        MsgBox(res.Key & " , " & res.Value)
+    End Sub
+
+    ''' <summary>
+    ''' Writes each name in the mapping table's last column that fails the Uniclass rules, with its
+    ''' reason, to the command line.
+    ''' </summary>
+    Private Async Sub Button9_Click(sender As Object, e As EventArgs) Handles Button9.Click
+        PrirorexUniclassConnect.UniclassTables = Await PrirorexUniclassConnect.CreateEveryTable(False, True)
+        Dim FindReplace As String(,) = CreateArrayFromLayerMappingTable(My.Resources.UKIE_Layer_Handles)
+        Dim Ed As Autodesk.AutoCAD.EditorInput.Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
+        For row As Integer = 1 To UBound(FindReplace) - 1
+            Dim LayerName As String = FindReplace(row, UBound(FindReplace, 2) - 1)
+            If String.IsNullOrEmpty(LayerName) Then Continue For
+            Dim check As KeyValuePair(Of Boolean, String) = PrirorexUniclassConnect.LayerIsUniclass(LayerName)
+            If Not check.Key Then Ed.WriteMessage(vbLf & "Info: '" & LayerName & "' is not Uniclass compliant: " & check.Value)
+        Next
+    End Sub
+
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
         Dim res As KeyValuePair(Of Boolean, String) = Convert2GG184(TextBoxUpdate.Text, True, False)
         MsgBox(res.Key & " , " & res.Value)

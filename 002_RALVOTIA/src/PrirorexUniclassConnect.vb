@@ -17,8 +17,12 @@ Imports Newtonsoft.Json
 ''' </summary>
 Module PrirorexUniclassConnect
 
-    Public Authority As String = "https://identity.thenbs.com/core"
-    Public Api As String = "https://toolkit-api.thenbs.com"
+    ''' <summary>
+    ''' The NBS identity and toolkit addresses; the UKIE_NBS_AUTHORITY and UKIE_NBS_API environment
+    ''' settings point them elsewhere.
+    ''' </summary>
+    Public Authority As String = If(Environment.GetEnvironmentVariable("UKIE_NBS_AUTHORITY"), "https://identity.thenbs.com/core")
+    Public Api As String = If(Environment.GetEnvironmentVariable("UKIE_NBS_API"), "https://toolkit-api.thenbs.com")
 
     Public CLientSecretID As String = "YOUR_CLIENT_ID"
     Public ClientSecret As String = "YOUR_CLIENT_SECRET"

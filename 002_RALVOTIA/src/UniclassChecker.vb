@@ -242,10 +242,14 @@ Public Class UniclassChecker
     End Sub
 
     Private Async Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
-
+        If Not CheckBoxFormatOnly.Checked Then PrirorexUniclassConnect.UniclassTables = Await PrirorexUniclassConnect.CreateEveryTable(CheckBoxNBSTables.Checked)
+        Dim res As KeyValuePair(Of Boolean, String) = PrirorexUniclassConnect.LayerIsGG184(TextBoxCheckGG184.Text, CheckBoxRespectCase.Checked, CheckBoxFormatOnly.Checked)
+        MsgBox(res.Key & " , " & res.Value)
     End Sub
 
     Private Async Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
-
+        If Not CheckBoxFormatOnly.Checked Then PrirorexUniclassConnect.UniclassTables = Await PrirorexUniclassConnect.CreateEveryTable(CheckBoxNBSTables.Checked)
+        Dim res As KeyValuePair(Of Boolean, String) = PrirorexUniclassConnect.LayerIsUniclass(TextBoxUniclass.Text, CheckBoxRespectCase.Checked, CheckBoxFormatOnly.Checked)
+        MsgBox(res.Key & " , " & res.Value)
     End Sub
 End Class
