@@ -133,4 +133,23 @@ Public Class SignToolTests
             Assert.Equal(1.5, References(db).Single(Function(r) r.Name = "R101").ScaleFactors.X)
         End Using
     End Sub
+    <Fact>
+    Public Sub PreviewImagesAreWrittenAsBitmapsForEveryBlock()
+        OpenExample("Drawing.dwg")
+        Dim root = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        For Each f In IO.Directory.GetFiles(IO.Path.Combine(Examples, "Data"), "*", IO.SearchOption.AllDirectories)
+            Dim target = root & f.Substring(Examples.Length)
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(target))
+            IO.File.Copy(f, target)
+        Next
+        HostApplicationServices.Current.AllUsersRootFolder = root & "/"
+        Using form As New FrontEndSignGUI
+            form.Show()
+            AnswerMessageBoxes(DialogResult.OK, Sub() form.Button1.PerformClick())
+            ' libgdiplus writes the image path as given, so under Mono the backslashes stay in the file name.
+            Dim bitmaps = IO.Directory.GetFiles(root, "*.bmp", IO.SearchOption.AllDirectories).Select(Function(f) f.Substring(f.LastIndexOfAny({"/"c, "\"c}) + 1)).ToList()
+            Assert.Contains("R101.bmp", bitmaps)
+            Assert.Contains("DS2-G-20.bmp", bitmaps)
+        End Using
+    End Sub
 End Class
