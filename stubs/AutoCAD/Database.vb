@@ -198,6 +198,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return New ObjectId
             End Get
         End Property
+        ''' <summary>
+        ''' Enumerates the ids of the objects that are not erased from a copy of the handles, so the
+        ''' caller may rename, add or erase records while it enumerates.
+        ''' </summary>
+        Friend Function LiveIds(handleValues As IEnumerable(Of Long)) As IEnumerator
+            Return handleValues.Where(Function(h) Not Db.Lookup(h).Erased).Select(Function(h) New ObjectId(Db, h)).ToList().GetEnumerator()
+        End Function
         Public Sub UpgradeOpen()
             WriteEnabled = True
         End Sub
@@ -397,8 +404,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 End If
             Next
             For Each pair In mapping.Map
-                Dim copy = target.Lookup(pair.Value.HandleValue)
-                If TypeOf copy Is Hatch Then DirectCast(copy, Hatch).Associated = DirectCast(copy, Hatch).Associated.Select(Function(h) If(mapping.Map.ContainsKey(New ObjectId(pair.Key.Db, h)), mapping.Map(New ObjectId(pair.Key.Db, h)).HandleValue, h)).ToList()
+                Dim copy = TryCast(target.Lookup(pair.Value.HandleValue), Hatch)
+                If copy Is Nothing Then Continue For
+                Dim source = pair.Key.Db
+                copy.Associated = copy.Associated.Select(Function(h)
+                                                             Dim mapped = mapping.Lookup(New ObjectId(source, h))
+                                                             Return If(mapped.IsNull, h, mapped.HandleValue)
+                                                         End Function).ToList()
             Next
         End Sub
 
@@ -528,7 +540,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 _db.Objects.Remove(h)
             Next
             For Each pair In _saved
-                If _db.Objects.ContainsKey(pair.Key) Then _db.Objects(pair.Key).LoadState(pair.Value) Else _db.Objects(pair.Key) = pair.Value
+                _db.Objects(pair.Key).LoadState(pair.Value)
             Next
             _db.Transactions.Remove(Me)
         End Sub

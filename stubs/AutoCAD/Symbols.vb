@@ -43,7 +43,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return record.ObjectId
         End Function
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return RecordHandles.Where(Function(h) Not Db.Lookup(h).Erased).Select(Function(h) New ObjectId(Db, h)).ToList().GetEnumerator()
+            Return LiveIds(RecordHandles)
         End Function
     End Class
 
@@ -119,7 +119,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return ent.ObjectId
         End Function
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return EntityHandles.Where(Function(h) Not Db.Lookup(h).Erased).Select(Function(h) New ObjectId(Db, h)).ToList().GetEnumerator()
+            Return LiveIds(EntityHandles)
         End Function
     End Class
 End Namespace
