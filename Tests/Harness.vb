@@ -49,6 +49,13 @@ Friend Module Harness
         End Using
     End Function
 
+    Friend Function ModelSpace(db As Database) As List(Of Entity)
+        Using t = db.TransactionManager.StartTransaction()
+            Return DirectCast(t.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead), BlockTableRecord).Cast(Of ObjectId).
+                Select(Function(i) DirectCast(t.GetObject(i, OpenMode.ForRead), Entity)).ToList()
+        End Using
+    End Function
+
     Friend Function Layer(db As Database, name As String) As LayerTableRecord
         Using t = db.TransactionManager.StartTransaction()
             Return DirectCast(t.GetObject(DirectCast(t.GetObject(db.LayerTableId, OpenMode.ForRead), LayerTable)(name), OpenMode.ForRead), LayerTableRecord)

@@ -89,10 +89,7 @@ Public Class SignToolTests
         Assert.Null(CompileData(signs, New BlockTableRecord With {.Name = "Z999"}))
     End Sub
     Private Function References(db As Database) As List(Of BlockReference)
-        Using t = db.TransactionManager.StartTransaction()
-            Return DirectCast(t.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead), BlockTableRecord).Cast(Of ObjectId).
-                Select(Function(i) t.GetObject(i, OpenMode.ForRead)).OfType(Of BlockReference).ToList()
-        End Using
+        Return ModelSpace(db).OfType(Of BlockReference).ToList()
     End Function
 
     Private Function Insert(form As FrontEndSignGUI, search As String, size As String, point As String, answer As DialogResult) As List(Of String)
