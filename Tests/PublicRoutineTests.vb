@@ -68,7 +68,6 @@ Public Class PublicRoutineTests
 
     <Fact>
     Public Sub LayerReportsListEachRowWithNaForAnImportedLayer()
-        OpenExample("Drawing.dwg")
         Dim rows As New List(Of KeyValuePair(Of KeyValuePair(Of String, String), KeyValuePair(Of String, Boolean))) From {
             New KeyValuePair(Of KeyValuePair(Of String, String), KeyValuePair(Of String, Boolean))(New KeyValuePair(Of String, String)("C-OldKerbs", "C-Ss_30_10_30-M_Kerbs"), New KeyValuePair(Of String, Boolean)("Renamed", True)),
             New KeyValuePair(Of KeyValuePair(Of String, String), KeyValuePair(Of String, Boolean))(New KeyValuePair(Of String, String)("", "C-Co_80_35-M_Roads"), New KeyValuePair(Of String, Boolean)("Imported", False))}
