@@ -18,7 +18,7 @@ Public Class NBSServiceFixture
         Dim ignored = PrirorexUniclassConnect.CheckAllTablesAreValid()
         Assert.Equal("One or more of the NBS Tables are missing", ignored.Value)
         OpenExample("Drawing.dwg")
-        Call New Commands().UpdateCachedUniclassTables().Wait()
+        AutoCADHost.Host.RunCommand(GetType(Commands).Assembly, "UKIEUPDATECACHEDUNICLASSTABLES")
     End Sub
     Public Sub Dispose() Implements IDisposable.Dispose
         _service.Kill()
@@ -80,7 +80,7 @@ Public Class ComplianceTests
         Dim text = IO.File.ReadAllText(formatOnly)
         Assert.Contains("does NOT reference the Uniclass Tables", text)
         Assert.DoesNotContain("C-Ss_99_99-M_Unknown", text)
-        Assert.Contains("Junk Layer", text)
+        Assert.Contains("Junk Layer" & vbTab & "False" & vbTab & "Format: [FormatIncorrectNotEnough'-']", text.Split({vbLf}, StringSplitOptions.None))
     End Sub
 
     <Fact>
@@ -97,7 +97,7 @@ Public Class ComplianceTests
     <Fact>
     Public Sub MigrationRenamesUniclassLayersAndObjectDefaultsToGG184()
         Dim doc = OpenExample("Drawing.dwg")
-        Call New Commands().MigrateToGG184().Wait()
+        AutoCADHost.Host.RunCommand(GetType(Commands).Assembly, "UKIEMIGRATETOGG184")
         Dim names = LayerNames(doc.Database)
         Assert.Contains("C-Ss2510-M-Walls", names)
         Assert.DoesNotContain("C-Ss_25_10-M_Walls", names)
@@ -111,6 +111,9 @@ Public Class ComplianceTests
     <Fact>
     Public Sub MappingTableCheckReportsTheLastColumnsNonCompliantNames()
         OpenExample("Drawing.dwg")
+        ' Without tables every classification is missing, so every name in the column is reported.
+        Dim cache = PrirorexUniclassConnect.LocalNBSTableLocation
+        PrirorexUniclassConnect.LocalNBSTableLocation = IO.Path.Combine(IO.Path.GetTempPath(), "no-tables")
         Dim output As New IO.StringWriter
         Dim standard = Console.Out
         Console.SetOut(output)
@@ -120,8 +123,9 @@ Public Class ComplianceTests
             form.Button9.PerformClick()
         End Using
         Console.SetOut(standard)
+        PrirorexUniclassConnect.LocalNBSTableLocation = cache
         Dim reported = output.ToString().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Where(Function(l) l.StartsWith("Info: '")).ToList()
-        Assert.Single(reported)
-        Assert.Contains("'####LEGACY:C-Ss_30_10_30-M_Kerbs' is not Uniclass compliant: RoleShouldBeSingleCharacter'####LEGACY:C'", reported(0))
+        Assert.Equal(4, reported.Count)
+        Assert.Equal("Info: 'C-Ss_30_10_30-M_Kerbs' is not Uniclass compliant: ClassificationNotFound'Ss_30_10_30'", reported(3))
     End Sub
 End Class

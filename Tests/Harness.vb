@@ -16,7 +16,7 @@ Friend Module Harness
 
     ''' <summary>A copy of an example drawing, opened as the active document.</summary>
     Friend Function OpenExample(name As String) As Document
-        Core.Application.Preferences.Files.QNewTemplateFile = IO.Path.Combine(Examples, "Template.dwt")
+        Autodesk.AutoCAD.ApplicationServices.Application.Preferences.Files.QNewTemplateFile = IO.Path.Combine(Examples, "Template.dwt")
         HostApplicationServices.Current.AllUsersRootFolder = Examples & "/"
         Dim copy = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & "-" & name)
         IO.File.Copy(IO.Path.Combine(Examples, name), copy)
@@ -41,6 +41,14 @@ Friend Module Harness
             timer.Stop()
         End Try
         Return texts
+    End Function
+
+    ''' <summary>The text pieces that a PDF's pages show, one a line.</summary>
+    Friend Function PdfText(file As String) As String
+        Dim reader As New iTextSharp.text.pdf.PdfReader(file)
+        Dim content = String.Concat(Enumerable.Range(1, reader.NumberOfPages).Select(Function(p) Text.Encoding.GetEncoding("iso-8859-1").GetString(reader.GetPageContent(p))))
+        Return String.Join(vbLf, Text.RegularExpressions.Regex.Matches(content, "\(((?:\\.|[^\\)])*)\)Tj").Cast(Of Text.RegularExpressions.Match).
+            Select(Function(m) Text.RegularExpressions.Regex.Replace(m.Groups(1).Value, "\\(.)", "$1")))
     End Function
 
     Friend Function LayerNames(db As Database) As List(Of String)

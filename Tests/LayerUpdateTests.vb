@@ -56,6 +56,7 @@ Public Class LayerUpdateTests
         Assert.DoesNotContain("Junk Layer", names)
         Assert.DoesNotContain("C-Ss1234-M-Drains", names)
         Assert.Contains("Old Walls", names)
+        Assert.All(ModelSpace(db), Sub(e) Assert.Contains(e.Layer, names))
         ' Object defaults, entities and filters follow the template.
         Dim settings = CivilDocument.GetCivilDocument(db).Settings.DrawingSettings.ObjectLayerSettings
         Assert.Equal("C-Ss_50_30-M_Alignments", settings.GetObjectLayerSetting(SettingsObjectLayerType.Alignment).LayerName)
@@ -73,6 +74,28 @@ Public Class LayerUpdateTests
     End Sub
 
     <Fact>
+    Public Sub ARenameOntoATakenNameIsReportedAsFailed()
+        Dim doc = OpenExample("Drawing.dwg")
+        Dim rename As New List(Of KeyValuePair(Of String, String)) From {New KeyValuePair(Of String, String)("OLD-Surfaces", "c-ss_50-m_alignments")}
+        Assert.False(PrirorexModule.ProcessLayers(doc, "Rename", rename, New List(Of TransposedLayer), False).Single().Value.Value)
+        Dim names = LayerNames(doc.Database)
+        Assert.Single(names, Function(n) n.Equals("C-Ss_50-M_Alignments", StringComparison.OrdinalIgnoreCase))
+        Assert.Contains("OLD-Surfaces", names)
+    End Sub
+
+    <Fact>
+    Public Sub TheHandleMatchFindsALayerWrittenAfterEntities()
+        ' Enough entities before the layer to reach its handle if they were numbered first.
+        Dim drawing = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".dwg")
+        IO.File.WriteAllLines(drawing, Enumerable.Repeat("ENTITY|type=Line|layer=C-Ac1575-M-GeologicalConcrete", 8).Concat({"LAYER|handle=20|name=C-Ac1575-M-GeologicalConcrete"}))
+        Dim doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Open(drawing)
+        Dim template As New Database(False, True)
+        template.ReadDwgFile(IO.Path.Combine(Examples, "Template.dwt"), IO.FileShare.Read, True, "")
+        Dim renames = PrirorexModule.ChangeLayersThatMatch(doc, PrirorexModule.CreateArrayFromLayerMappingTable(RALVOTIA.My.Resources.UKIE_Layer_Handles), PrirorexModule.DWGLayerClass(template, False), False)
+        Assert.Equal(New KeyValuePair(Of String, String)("C-Ac1575-M-GeologicalConcrete", "C-Ac_15_75_45-M_GeologicalConcrete"), renames.Single())
+    End Sub
+
+    <Fact>
     Public Sub ProcessWithoutUpdatesLeavesTheDrawingAndProposesTheChanges()
         Dim result = RunProcess(False)
         Dim original As New Database(False, True)
@@ -86,12 +109,14 @@ Public Class LayerUpdateTests
 
     <Fact>
     Public Sub EachReportFormatWritesAFileOfThatKind()
-        Dim pdf = RunProcess(True, Function(f) f.RadioButtonPDF).Value
-        Assert.Equal("%PDF", IO.File.ReadAllText(pdf).Substring(0, 4))
+        Dim pdf = PdfText(RunProcess(True, Function(f) f.RadioButtonPDF).Value)
+        Assert.Contains("Changes made to Layers in", pdf)
+        Assert.Contains("C-Ac_15_75_45-M_GeologicalConcrete", pdf)
+        Assert.Contains("Object Default Name", pdf)
+        Assert.DoesNotContain("font-family", pdf)
         Dim text = RunProcess(True, Function(f) f.RadioButtonTEXT).Value
         Assert.EndsWith(".txt", text)
-        Assert.DoesNotContain("<td", IO.File.ReadAllText(text))
-        Assert.Contains("Changes made to Layers in", IO.File.ReadAllText(text))
+        Assert.Contains("C-Ac1575-M-GeologicalConcrete" & vbTab & "C-Ac_15_75_45-M_GeologicalConcrete", IO.File.ReadAllLines(text))
         Dim excel = RunProcess(True, Function(f) f.RadioButtonExcel).Value
         Assert.EndsWith(".xls", excel)
         Assert.Contains("<table", IO.File.ReadAllText(excel))

@@ -36,6 +36,10 @@ Public Class SignToolTests
             form.ComboBoxSCHEDULES.Text = "Regulatory"
             form.ComboBoxSCHEDULES.SelectedIndex = 1
             Assert.Equal({"R101", "R102_600", "R103.1a"}, Listed(form))
+            ' Typed text that names no schedule, with characters that no path may hold, lists nothing.
+            form.ComboBoxSCHEDULES.Text = "Regulatory""|"
+            form.ButtonFind.PerformClick()
+            Assert.Empty(Listed(form))
             form.ComboBoxSCHEDULES.SelectedIndex = form.ComboBoxSCHEDULES.Items.IndexOf("UK-Sch12-Primary")
             Assert.Equal({"DS2-M-10", "DS2-G-20"}, Listed(form))
             form.ComboBoxShape.SelectedIndex = form.ComboBoxShape.Items.IndexOf("Variable Plate")
@@ -143,10 +147,16 @@ Public Class SignToolTests
         Using form As New FrontEndSignGUI
             form.Show()
             AnswerMessageBoxes(DialogResult.OK, Sub() form.Button1.PerformClick())
-            ' libgdiplus writes the image path as given, so under Mono the backslashes stay in the file name.
-            Dim bitmaps = IO.Directory.GetFiles(root, "*.bmp", IO.SearchOption.AllDirectories).Select(Function(f) f.Substring(f.LastIndexOfAny({"/"c, "\"c}) + 1)).ToList()
+            Dim bitmaps = IO.Directory.GetFiles(form.ImageLocation, "*.bmp").Select(Function(f) IO.Path.GetFileName(f)).ToList()
             Assert.Contains("R101.bmp", bitmaps)
             Assert.Contains("DS2-G-20.bmp", bitmaps)
+        End Using
+        ' Opened again, the tool shows the written image of a block that had none.
+        Using form As New FrontEndSignGUI
+            form.Show()
+            form.TextBoxFreeSearch.Text = "W503"
+            form.ListViewBlocks.Items(0).Selected = True
+            Assert.NotNull(form.PictureBoxBlockThumbNail.Image)
         End Using
     End Sub
 End Class

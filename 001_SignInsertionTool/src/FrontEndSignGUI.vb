@@ -479,7 +479,7 @@ Public Class FrontEndSignGUI
                     include = Mid(SignInfo.PartId, 3, 1) = DirectionalStyles(DirectionalStyles.FindIndex(Function(item As DirectionalStyle) item.Name = selectedDirectionalStyle)).Index
                 Else
                     'convert the schedule to a container name depending on shape selected
-                    ScheduleSearchCriteria = IO.Path.GetFullPath(BaseDirectory.ToUpper & ("\BASE-" & Schedule & ".DWG").ToUpper)
+                    ScheduleSearchCriteria = (BaseDirectory.ToUpper & ("\BASE-" & Schedule & ".DWG").ToUpper).Replace("\", IO.Path.DirectorySeparatorChar)
                     include = If(SignInfo.Container.toUpper = ScheduleSearchCriteria, True, False)
                 End If
             End If
@@ -637,7 +637,7 @@ Public Class FrontEndSignGUI
                                         If File.Exists(imageFilePath) Then
                                             File.Delete(imageFilePath)
                                         End If
-                                        TBimage.Save(imageFilePath)
+                                        TBimage.Save(IO.Path.GetFullPath(imageFilePath))
                                     End If
 
                                 Next

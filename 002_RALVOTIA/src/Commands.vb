@@ -3,7 +3,7 @@ Imports Autodesk.AutoCAD.Runtime
 
 ''' <summary>
 ''' The commands that AutoCAD calls once it has loaded this plug-in. The download and migration
-''' commands return their task so that the caller can wait for the awaited work to end.
+''' commands are Async Subs: AutoCAD's message loop runs their awaited work after they return.
 ''' </summary>
 Public Class Commands
 
@@ -22,16 +22,16 @@ Public Class Commands
     End Sub
 
     <CommandMethod("UKIEUPDATECACHEDUNICLASSTABLES")>
-    Public Async Function UpdateCachedUniclassTables() As Task
+    Public Async Sub UpdateCachedUniclassTables()
         Directory.CreateDirectory(PrirorexUniclassConnect.LocalNBSTableLocation)
         Dim AllFetched As Boolean = Await PrirorexUniclassConnect.CreateAllTables(False, True)
         Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(vbLf & If(AllFetched, "Info: every NBS Uniclass table was downloaded to '" & PrirorexUniclassConnect.LocalNBSTableLocation & "'", "Error: one or more NBS Uniclass tables could not be downloaded") & vbLf)
-    End Function
+    End Sub
 
     <CommandMethod("UKIEMIGRATETOGG184")>
-    Public Async Function MigrateToGG184() As Task
+    Public Async Sub MigrateToGG184()
         Dim db = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
         PrirorexUniclassConnect.UniclassTables = Await PrirorexUniclassConnect.Createtables(db, False, True, True)
         PrirorexModule.MigrateAllLayersToGG184()
-    End Function
+    End Sub
 End Class

@@ -208,6 +208,8 @@ Partial Public Class FrontEndGUI
         For row As Integer = 1 To UBound(FindReplace) - 1
             Dim LayerName As String = FindReplace(row, UBound(FindReplace, 2) - 1)
             If String.IsNullOrEmpty(LayerName) Then Continue For
+            ' A legacy marker names its layer after the marker's 11 characters, as the update reads it.
+            If Strings.Left(LayerName, 11) = "####LEGACY:" Then LayerName = Mid(LayerName, 12)
             Dim check As KeyValuePair(Of Boolean, String) = PrirorexUniclassConnect.LayerIsUniclass(LayerName)
             If Not check.Key Then Ed.WriteMessage(vbLf & "Info: '" & LayerName & "' is not Uniclass compliant: " & check.Value)
         Next

@@ -150,7 +150,7 @@ Module PrirorexModule
     Public Function CreateArrayFromLayerMappingTable(LayerMappingTable As String) As String(,)
         Try
 
-            Dim Lines() As String = LayerMappingTable.Split(Environment.NewLine)
+            Dim Lines() As String = LayerMappingTable.Split({Environment.NewLine}, StringSplitOptions.None)
             Dim hashed As Boolean = (Not FindCol(Lines(0), 0, True) = "ANDLE") ' this bit is a fudge in case the array does not have a header
             Dim width As String() = Lines(0).Split(",".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
             Dim Incept(Lines.Length, width.Length) As String
@@ -1138,7 +1138,7 @@ Module PrirorexModule
     ''' The template that QNEW starts new drawings from, as AutoCAD's file preferences give it.
     ''' </summary>
     Function GetQNEWTemplate() As String
-        Return Core.Application.Preferences.Files.QNewTemplateFile
+        Return Autodesk.AutoCAD.ApplicationServices.Application.Preferences.Files.QNewTemplateFile
     End Function
 
 End Module

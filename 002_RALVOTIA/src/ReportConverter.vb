@@ -28,9 +28,9 @@ Public Class ReportConverter
                 Case FileType.Html, FileType.Excel, FileType.Doc
                     File.Copy(HtmlFile, TargetFile, True)
                 Case FileType.Text
-                    Dim page As String = File.ReadAllText(HtmlFile)
-                    page = Regex.Replace(page, "<head>.*?</head>", "", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
-                    page = Regex.Replace(page, "</td>", vbTab, RegexOptions.IgnoreCase)
+                    ' One line a row, its cells separated by tabs; a cell's own line breaks are kept.
+                    Dim page As String = Regex.Replace(File.ReadAllText(HtmlFile), ">\s+<", "><")
+                    page = Regex.Replace(page, "</td><td", vbTab & "<td", RegexOptions.IgnoreCase)
                     page = Regex.Replace(page, "<br>|</tr>|</p>|</h\d>|<hr>", vbLf, RegexOptions.IgnoreCase)
                     page = Regex.Replace(page, "<[^>]*>", "")
                     page = Regex.Replace(page, "\n\s*\n+", vbLf)

@@ -3,9 +3,15 @@ Imports System.IO
 ''' <summary>
 ''' Writes an HTML report to the file it is given, one element per call. Text is written as given,
 ''' so callers may embed markup such as font tags and line breaks. HtmlEnd closes the file.
+''' Tables do not nest, as a browser shows them: a table, heading, line or rule begun while a table
+''' is open closes that table first. A table and its rows are written with their first cell, so
+''' the page stays well formed for every format.
 ''' </summary>
 Public Class ReportWriter
     Private ReadOnly _writer As StreamWriter
+    Private _pendingTable As String
+    Private _tableOpen As Boolean
+    Private _rowOpen As Boolean
 
     Public Sub New(filename As String)
         _writer = New StreamWriter(filename, False, System.Text.Encoding.UTF8)
@@ -17,8 +23,7 @@ Public Class ReportWriter
     End Sub
 
     Public Sub RenderHeader(title As String)
-        _writer.WriteLine("<head><meta charset='utf-8'><title>" & title & "</title>")
-        _writer.WriteLine("<style>body{font-family:Arial,sans-serif;font-size:10pt} td{padding:2px 6px;vertical-align:top}</style></head>")
+        _writer.WriteLine("<head><meta charset='utf-8'></head>")
     End Sub
 
     Public Sub BodyBegin()
@@ -26,6 +31,7 @@ Public Class ReportWriter
     End Sub
 
     Public Sub RenderH(text As String, Optional level As Integer = 1, Optional align As String = "left")
+        TableEnd()
         _writer.WriteLine("<h" & level & " align='" & align & "'>" & text & "</h" & level & ">")
     End Sub
 
@@ -39,33 +45,41 @@ Public Class ReportWriter
     End Sub
 
     Public Sub RenderHr()
+        TableEnd()
         _writer.WriteLine("<hr>")
     End Sub
 
     Public Sub RenderBr()
+        TableEnd()
         _writer.WriteLine("<br>")
     End Sub
 
     Public Sub RenderLine(text As String, Optional bold As Boolean = False)
+        TableEnd()
         _writer.WriteLine("<p>" & If(bold, "<b>" & text & "</b>", text) & "</p>")
     End Sub
 
     ''' <summary>A number sets the border width; any other text names the table, which gets a border.</summary>
     Public Sub TableBegin(name As String)
+        TableEnd()
         If IsNumeric(name) Then
-            _writer.WriteLine("<table border='" & name & "'>")
+            _pendingTable = "<table border='" & name & "'>"
         Else
-            _writer.WriteLine("<table border='1' id='" & name & "'>")
+            _pendingTable = "<table border='1' id='" & name & "'>"
         End If
     End Sub
 
     Public Sub TrBegin()
-        _writer.WriteLine("<tr>")
+        TrEnd()
     End Sub
 
     Public Sub RenderTd(text As String, Optional bold As Boolean = False, Optional align As String = "left", Optional colSpan As Integer = 1,
                         Optional rowSpan As Integer = 1, Optional width As String = "", Optional vAlign As String = "top",
                         Optional backColour As String = "", Optional textColour As String = "")
+        If Not _tableOpen Then _writer.WriteLine(_pendingTable)
+        If Not _rowOpen Then _writer.WriteLine("<tr>")
+        _tableOpen = True
+        _rowOpen = True
         Dim cell As String = If(bold, "<b>" & text & "</b>", text)
         If textColour <> "" Then cell = "<font color='" & textColour & "'>" & cell & "</font>"
         _writer.WriteLine("<td align='" & align & "' valign='" & vAlign & "' colspan='" & colSpan & "' rowspan='" & rowSpan & "'" &
@@ -73,14 +87,18 @@ Public Class ReportWriter
     End Sub
 
     Public Sub TrEnd()
-        _writer.WriteLine("</tr>")
+        If _rowOpen Then _writer.WriteLine("</tr>")
+        _rowOpen = False
     End Sub
 
     Public Sub TableEnd()
-        _writer.WriteLine("</table>")
+        TrEnd()
+        If _tableOpen Then _writer.WriteLine("</table>")
+        _tableOpen = False
     End Sub
 
     Public Sub BodyEnd()
+        TableEnd()
         _writer.WriteLine("</body>")
     End Sub
 

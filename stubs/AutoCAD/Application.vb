@@ -8,8 +8,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
         Private Shared ReadOnly SystemVariables As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
             {"CMDECHO", CShort(1)}, {"ATTREQ", CShort(1)}, {"FILEDIA", CShort(1)}}
         Public Shared ReadOnly Property DocumentManager As New DocumentCollection
-        ''' <summary>Late-bound as in AutoCAD: Preferences.Files.QNewTemplateFile.</summary>
-        Public Shared ReadOnly Property Preferences As New Preferences
         Public Shared Function GetSystemVariable(name As String) As Object
             If Not SystemVariables.ContainsKey(name) Then Throw New ArgumentException("Unknown system variable " & name)
             Return SystemVariables(name)
@@ -27,6 +25,8 @@ End Namespace
 Namespace Autodesk.AutoCAD.ApplicationServices
     Public Class Application
         Inherits Core.Application
+        ''' <summary>Late-bound as in AutoCAD: Preferences.Files.QNewTemplateFile.</summary>
+        Public Shared ReadOnly Property Preferences As Object = New Preferences
     End Class
 
     Public Class Preferences

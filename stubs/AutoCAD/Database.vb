@@ -364,6 +364,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         ''' <summary>Stores the object under its own handle, or a new one when it has none.</summary>
         Friend Function Add(obj As DBObject) As ObjectId
+            Dim ent = TryCast(obj, Entity)
+            If ent IsNot Nothing AndAlso ent.LayerHandle = 0 Then ent.LayerHandle = LayerTable(ent.PendingLayer).HandleValue
             If obj.HandleValue = 0 OrElse Objects.ContainsKey(obj.HandleValue) Then obj.HandleValue = NextHandle
             NextHandle = Math.Max(NextHandle, obj.HandleValue + 1)
             obj.Db = Me
@@ -436,19 +438,23 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Friend Shared Function CloneEntity(source As Entity, target As Database, mapping As IdMapping, cloning As DuplicateRecordCloning) As Entity
-            CloneSymbol(source.Db.LayerTable.Find(source.Layer), target.LayerTable, cloning)
+            Dim layer = CloneSymbol(source.Db.LayerTable.Find(source.Layer), target.LayerTable, cloning)
             Dim copy = DirectCast(source.SaveState(), Entity)
-            copy.HandleValue = 0 : copy.Db = Nothing : copy.OwnerHandle = 0
+            copy.HandleValue = 0 : copy.Db = Nothing : copy.OwnerHandle = 0 : copy.LayerHandle = layer.HandleValue
             If TypeOf source Is DBText AndAlso DirectCast(source, DBText).StyleHandle <> 0 Then
                 Dim style = source.Db.Lookup(DirectCast(source, DBText).StyleHandle)
                 DirectCast(copy, DBText).StyleHandle = CloneSymbol(DirectCast(style, SymbolTableRecord), target.TextStyleTable, DuplicateRecordCloning.Ignore).HandleValue
             End If
+            target.Add(copy)
             If TypeOf source Is BlockReference Then
                 Dim def = DirectCast(source.Db.Lookup(DirectCast(source, BlockReference).BlockHandle), BlockTableRecord)
                 DirectCast(copy, BlockReference).BlockHandle = CloneBlock(def, target, mapping, DuplicateRecordCloning.Ignore).HandleValue
                 DirectCast(copy, BlockReference).AttributeHandles.Clear()
+                For Each h In DirectCast(source, BlockReference).AttributeHandles
+                    Dim attribute = CloneEntity(DirectCast(source.Db.Lookup(h), Entity), target, mapping, cloning)
+                    DirectCast(copy, BlockReference).AttributeCollection.AppendAttribute(DirectCast(attribute, AttributeReference))
+                Next
             End If
-            target.Add(copy)
             Return copy
         End Function
 

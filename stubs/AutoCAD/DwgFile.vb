@@ -2,7 +2,8 @@
 ' .dwt names but hold plain text, one record a line, "KIND|key=value|key=value...". Lines starting
 ' with # are comments. Kinds: MEASUREMENT, LINETYPE, TEXTSTYLE, LAYER (with its hex handle), BLOCK,
 ' ENTITY (in the block named by "block", model space when none), FILTER (path "Parent/Child"),
-' OBJECTLAYER (Civil 3D object type and layer) and STYLE (Civil 3D point and label styles).
+' OBJECTLAYER (Civil 3D object type and layer) and STYLE (Civil 3D point and label styles). Layers
+' keep the handles written for them, and an entity may come before the layer or block that it names.
 Imports System.Globalization
 Imports Autodesk.AutoCAD.Colors
 Imports Autodesk.AutoCAD.Geometry
@@ -31,10 +32,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim labels As New Dictionary(Of String, Entity)(StringComparer.OrdinalIgnoreCase)
             Dim links As New List(Of KeyValuePair(Of Hatch, String))
             Dim tree = db.LayerFilters
-            For Each raw In IO.File.ReadAllLines(fileName)
-                Dim line = raw.Trim()
-                If line = "" OrElse line.StartsWith("#") Then Continue For
-                Dim kind = line.Split("|"c)(0).Trim().ToUpperInvariant()
+            Dim lines = IO.File.ReadAllLines(fileName).Select(Function(l) l.Trim()).Where(Function(l) l <> "" AndAlso Not l.StartsWith("#")).ToList()
+            Dim kindOf = Function(l As String) l.Split("|"c)(0).Trim().ToUpperInvariant()
+            ' Records keep the handles written for them, the rest are numbered above those, and
+            ' entities come after the layers and blocks that they name.
+            db.NextHandle = Math.Max(db.NextHandle, lines.Select(Function(l) Long.Parse(Value(Fields(l), "handle", "0"), NumberStyles.HexNumber) + 1).DefaultIfEmpty(0).Max())
+            For Each line In lines.OrderBy(Function(l) kindOf(l) = "ENTITY")
+                Dim kind = kindOf(line)
                 Dim f = Fields(line)
                 Select Case kind
                     Case "MEASUREMENT"

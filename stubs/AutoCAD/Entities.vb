@@ -10,7 +10,20 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Points As New List(Of Point3d)
         Friend Size As Double
         Friend GraphicsModified As Integer
-        Public Property Layer As String = "0"
+        Friend LayerHandle As Long
+        Friend PendingLayer As String = "0"
+        ''' <summary>
+        ''' In a drawing the entity holds its layer's handle, so a renamed layer gives its new name, and
+        ''' a name that no layer of the drawing has throws; until then it keeps the name it was given.
+        ''' </summary>
+        Public Property Layer As String
+            Get
+                Return If(Db Is Nothing OrElse LayerHandle = 0, PendingLayer, DirectCast(Db.Lookup(LayerHandle), SymbolTableRecord).Name)
+            End Get
+            Set(value As String)
+                If Db Is Nothing Then PendingLayer = value Else LayerHandle = Db.LayerTable(value).HandleValue
+            End Set
+        End Property
         Public Property Color As Color = Color.FromColorIndex(ColorMethod.ByLayer, 256)
         ''' <summary>Moves every point and scales the size (radius, text height) with the matrix.</summary>
         Public Overridable Sub TransformBy(transform As Matrix3d)

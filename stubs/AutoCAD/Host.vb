@@ -1,6 +1,7 @@
 ' Stand-in for the AutoCAD program itself: opens a drawing as the active document, loads a plug-in
 ' assembly and runs its CommandMethod commands in order (or, given none, the assembly's entry point),
-' keeping the Windows Forms message loop going while a form that a command opened is shown.
+' keeping the Windows Forms message loop going while a form that a command opened is shown, and its
+' own loop while an Async Sub command's awaited work is pending.
 ' SAVEAS <file> among the commands writes the active drawing.
 '   acad.exe [--qnew <template>] [--root <folder>] <drawing> [<plug-in.dll> [COMMAND | SAVEAS <file>]...]
 ' The QNEW template and the all-users root folder also come from ACAD_QNEW and ACAD_ROOT, and default
@@ -17,7 +18,7 @@ Namespace AutoCADHost
         Public Function Main(args As String()) As Integer
             Dim rest As New List(Of String)(args)
             Dim examples = FindExamples()
-            Core.Application.Preferences.Files.QNewTemplateFile = If(TakeOption(rest, "--qnew"), If(Environment.GetEnvironmentVariable("ACAD_QNEW"), IO.Path.Combine(examples, "Template.dwt")))
+            Autodesk.AutoCAD.ApplicationServices.Application.Preferences.Files.QNewTemplateFile = If(TakeOption(rest, "--qnew"), If(Environment.GetEnvironmentVariable("ACAD_QNEW"), IO.Path.Combine(examples, "Template.dwt")))
             HostApplicationServices.Current.AllUsersRootFolder = If(TakeOption(rest, "--root"), If(Environment.GetEnvironmentVariable("ACAD_ROOT"), examples & IO.Path.DirectorySeparatorChar))
             If rest.Count = 0 Then
                 Console.Error.WriteLine("usage: acad.exe [--qnew <template>] [--root <folder>] <drawing> [<plug-in.dll> [COMMAND | SAVEAS <file>]...]")
@@ -67,7 +68,38 @@ Namespace AutoCADHost
             Return If(dir Is Nothing, "", IO.Path.Combine(dir.FullName, "examples"))
         End Function
 
-        ''' <summary>Runs one command and waits while it has a form open or a task running.</summary>
+        ''' <summary>
+        ''' The host thread's synchronization context while a command runs, as AutoCAD's message
+        ''' loop: an Async Sub command reports its start and end to it, and what is posted to it runs
+        ''' on the host's thread.
+        ''' </summary>
+        Private Class CommandContext
+            Inherits Threading.SynchronizationContext
+            Friend Pending As Integer
+            Private ReadOnly _posted As New Concurrent.ConcurrentQueue(Of Action)
+            Public Overrides Sub OperationStarted()
+                Threading.Interlocked.Increment(Pending)
+            End Sub
+            Public Overrides Sub OperationCompleted()
+                Threading.Interlocked.Decrement(Pending)
+            End Sub
+            Public Overrides Sub Post(d As Threading.SendOrPostCallback, state As Object)
+                _posted.Enqueue(Sub() d(state))
+            End Sub
+            ''' <summary>Runs what was posted; an error that a command throws is printed.</summary>
+            Friend Sub RunPosted()
+                Dim work As Action = Nothing
+                While _posted.TryDequeue(work)
+                    Try
+                        work()
+                    Catch ex As Exception
+                        Console.WriteLine(vbLf & ex.Message)
+                    End Try
+                End While
+            End Sub
+        End Class
+
+        ''' <summary>Runs one command and waits while it has a form open or async work pending.</summary>
         Public Sub RunCommand(plugin As Assembly, name As String)
             Dim method = plugin.GetTypes().SelectMany(Function(t) t.GetMethods()).FirstOrDefault(
                 Function(m) m.GetCustomAttributes(GetType(CommandMethodAttribute), False).Cast(Of CommandMethodAttribute).Any(Function(a) String.Equals(a.GlobalName, name, StringComparison.OrdinalIgnoreCase)))
@@ -77,13 +109,21 @@ Namespace AutoCADHost
             End If
             Console.WriteLine(vbLf & "Command: " & name.ToUpperInvariant())
             Dim target = If(method.IsStatic, Nothing, Activator.CreateInstance(method.DeclaringType))
-            Dim result = method.Invoke(target, Nothing)
-            Dim task = TryCast(result, Threading.Tasks.Task)
-            While (task IsNot Nothing AndAlso Not task.IsCompleted) OrElse System.Windows.Forms.Application.OpenForms.Cast(Of Form).Any(Function(f) f.Visible)
-                System.Windows.Forms.Application.DoEvents()
-                Threading.Thread.Sleep(10)
-            End While
-            If task IsNot Nothing AndAlso task.IsFaulted Then Console.WriteLine(vbLf & task.Exception.InnerException.Message)
+            Dim previous = Threading.SynchronizationContext.Current
+            Dim context As New CommandContext
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+            Try
+                method.Invoke(target, Nothing)
+                While context.Pending > 0 OrElse System.Windows.Forms.Application.OpenForms.Cast(Of Form).Any(Function(f) f.Visible)
+                    context.RunPosted()
+                    ' Windows Forms puts its own context in place once a control is made; its
+                    ' messages then need pumping too.
+                    If Threading.SynchronizationContext.Current IsNot context OrElse System.Windows.Forms.Application.OpenForms.Count > 0 Then System.Windows.Forms.Application.DoEvents()
+                    Threading.Thread.Sleep(10)
+                End While
+            Finally
+                Threading.SynchronizationContext.SetSynchronizationContext(previous)
+            End Try
         End Sub
     End Module
 End Namespace

@@ -62,7 +62,18 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public MustInherit Class SymbolTableRecord
         Inherits DBObject
-        Public Property Name As String = ""
+        Private _name As String = ""
+        ''' <summary>A name that another record of the same table already has, in any case, throws.</summary>
+        Public Property Name As String
+            Get
+                Return _name
+            End Get
+            Set(value As String)
+                Dim other = If(Db Is Nothing OrElse OwnerHandle = 0, Nothing, DirectCast(Db.Lookup(OwnerHandle), SymbolTable).Find(value))
+                If other IsNot Nothing AndAlso other IsNot Me Then Throw New Runtime.Exception(ErrorStatus.DuplicateRecordName, value)
+                _name = value
+            End Set
+        End Property
     End Class
 
     Public Class LinetypeTableRecord
