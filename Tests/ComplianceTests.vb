@@ -84,6 +84,21 @@ Public Class ComplianceTests
     End Sub
 
     <Fact>
+    Public Sub TheLiveListingGivesEachFoundLayersTreeAndNoneWhenTheToolkitDoesNotAnswer()
+        Dim doc = OpenExample("Drawing.dwg")
+        Dim walls = PrirorexUniclassConnect.CreateCompliancyList(doc.Database).Result.Single(Function(l) l.LayerName = "C-Ss_25_10-M_Walls")
+        Assert.True(walls.Compliant)
+        Assert.Equal({"Ss_25_10", "Ss_25", "Ss"}, walls.NotationList.Select(Function(p) p.Key))
+        Dim api = PrirorexUniclassConnect.Api
+        PrirorexUniclassConnect.Api = "http://127.0.0.1:5094"
+        Try
+            Assert.All(PrirorexUniclassConnect.CreateCompliancyList(doc.Database).Result, Sub(l) Assert.False(l.Compliant))
+        Finally
+            PrirorexUniclassConnect.Api = api
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheCodeChecksAnswerForTheirStandard()
         OpenExample("Drawing.dwg")
         Using form As New UniclassChecker

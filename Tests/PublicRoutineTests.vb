@@ -12,8 +12,10 @@ Public Class PublicRoutineTests
             Dim listing As New ArrayList
             form.ListRoot(doc, CivilDocument.GetCivilDocument(doc.Database).Styles, listing)
             Dim styles = listing.Cast(Of FrontEndGUI.StyleInfo).ToList()
-            Assert.Equal({"Standard", "Survey"}, styles.Select(Function(s) s.name))
+            ' Label styles are reached through the nested LabelStylesRoot and PointLabelStylesRoot.
+            Assert.Equal({"Standard", "Survey", "Point Number Only", "Elevation"}, styles.Select(Function(s) s.name))
             Assert.Equal("PointStyles", styles(0).Parent)
+            Assert.Equal("LabelStyles", styles(3).Parent)
             Assert.Equal("0.5", styles(0).paramValues("MarkerSize"))
             Assert.True(form.PointLabelStyleExists(CivilDocument.GetCivilDocument(doc.Database), "Elevation"))
             Assert.False(form.PointLabelStyleExists(CivilDocument.GetCivilDocument(doc.Database), "Nothing Like It"))

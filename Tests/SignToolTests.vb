@@ -129,6 +129,8 @@ Public Class SignToolTests
             Dim asked = Insert(form, "DS2-G", "400", "90,0", DialogResult.No)
             Assert.Contains("outside specification", String.Join("", asked))
             Assert.Equal(2, References(db).Count)
+            Assert.Contains("Enter the size as a number", String.Join("", Insert(form, "DS2-G", "big", "70,0", DialogResult.OK)))
+            Assert.Equal(2, References(db).Count)
             form.ComboBoxSCHEDULES.SelectedIndex = 0
             Assert.Empty(Insert(form, "R101", "900", "0,0", DialogResult.Yes))
             Assert.Equal(1.5, References(db).Single(Function(r) r.Name = "R101").ScaleFactors.X)

@@ -62,9 +62,8 @@ Public Class FrontEndSignGUI
             Dim STXlist As List(Of SignInfo) = GenerateDBTxt(TXTFilePath)
             'Fill shape drop down list
             For Each tx In STXlist
-                ' FindString matches items that start with the given text, ignoring case, so a
-                ' shape whose name is the start of one already listed is not added.
-                If ComboBoxShape.FindString(tx.Shape) = -1 Then
+                ' FindStringExact matches a whole item, ignoring case.
+                If ComboBoxShape.FindStringExact(tx.Shape) = -1 Then
                     ComboBoxShape.Items.Add(tx.Shape)
                 End If
             Next
@@ -338,8 +337,12 @@ Public Class FrontEndSignGUI
             'Get selected inteldataentry and size data
             Dim selectedEntry As SignInfo = CType(ButtonInsert.Tag, SignInfo)
             ' TextBoxManual is the single source of the size for both paths; the slider and size
-            ' combo only write into it, and it must hold a number.
-            Dim selectedSize As Double = TextBoxManual.Text
+            ' combo only write into it, and text that is not a number inserts nothing.
+            Dim selectedSize As Double
+            If Not Double.TryParse(TextBoxManual.Text, selectedSize) Then
+                MsgBox("Enter the size as a number")
+                Exit Sub
+            End If
 
             If selectedEntry.Shape = "Directional" Then
                 'Check size isn't outside defined scale, but must check not on defined list (from compile) but against variable bar
@@ -391,7 +394,7 @@ Public Class FrontEndSignGUI
 
     Private Sub CheckTransportStyles(currentDrawing As Autodesk.AutoCAD.ApplicationServices.Document)
         Try
-            Using acDB As Database = currentDrawing.Database
+            Dim acDB As Database = currentDrawing.Database
                 Using acTrans As Transaction = currentDrawing.Database.TransactionManager.StartTransaction()
 
                     Using acTable As TextStyleTable = acTrans.GetObject(acDB.TextStyleTableId, OpenMode.ForRead)
@@ -431,7 +434,6 @@ Public Class FrontEndSignGUI
                     End Using
 
                 End Using
-            End Using
         Catch
             ' Every failure in this method, not only a missing font, ends up at this message.
             MsgBox("Font Error!: UKIE specific windows fonts and\or AutoCAD text styles maybe missing?", MsgBoxStyle.Exclamation, "Font Error")
@@ -606,7 +608,7 @@ Public Class FrontEndSignGUI
         MsgBox("Inserted all blocks. will now created images")
         Using tr As Transaction = _
                 currentDrawing.TransactionManager.StartTransaction()
-            Using acDB As Database = currentDrawing.Database
+            Dim acDB As Database = currentDrawing.Database
                 'Reference the BlockTable for the current database
                 Using acBlkTbl As BlockTable = tr.GetObject(acDB.BlockTableId, OpenMode.ForRead)
 
@@ -638,6 +640,7 @@ Public Class FrontEndSignGUI
                                             File.Delete(imageFilePath)
                                         End If
                                         TBimage.Save(IO.Path.GetFullPath(imageFilePath))
+                                        TBimage.Dispose()
                                     End If
 
                                 Next
@@ -649,7 +652,6 @@ Public Class FrontEndSignGUI
                     Next
 
                 End Using
-            End Using
 
         End Using
     End Sub

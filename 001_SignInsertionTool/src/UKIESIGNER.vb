@@ -301,10 +301,10 @@ Public Module UKIESIGNER
     Public Function GrabImageFromFolderBasedOnBlockName(BlockName As String, ImageListings As List(Of KeyValuePair(Of String, String))) As Drawing.Bitmap
         For Each ImageListing As KeyValuePair(Of String, String) In ImageListings
             If BlockName = Left(ImageListing.Key, Len(ImageListing.Key) - 4) Then
-                Using fs As New FileStream(ImageListing.Value, FileMode.Open)
+                Using fs As New FileStream(ImageListing.Value, FileMode.Open), decoded As Drawing.Image = FromStream(fs)
                     ' A new Bitmap is built from the decoded image, so the result does not depend
-                    ' on the stream closed at End Using.
-                    Return New Drawing.Bitmap(FromStream(fs))
+                    ' on the stream and image released at End Using.
+                    Return New Drawing.Bitmap(decoded)
                 End Using
             End If
         Next
@@ -347,7 +347,7 @@ Public Module UKIESIGNER
     Public Function DoesBlockExist(CurrentlyOpenDrawing As Document, BlockName As String) As Boolean
         DoesBlockExist = False
         Try
-            Using db As Database = CurrentlyOpenDrawing.Database
+            Dim db As Database = CurrentlyOpenDrawing.Database
                 Using AcadTrans As Transaction = db.TransactionManager.StartTransaction()
                     Dim blkTbl As BlockTable
                     blkTbl = AcadTrans.GetObject(db.BlockTableId, OpenMode.ForRead)
@@ -362,7 +362,6 @@ Public Module UKIESIGNER
                     Next
                     blkTbl.Dispose()
                 End Using
-            End Using
         Catch
             MsgBox("Error: Unable TypeOf find status Of block", vbExclamation, "DoesBlockExist")
         End Try
@@ -375,7 +374,7 @@ Public Module UKIESIGNER
         If BlockName = NewBlockName Then Return True
         RenameBlockRecord = False
         Try
-            Using db As Database = CurrentlyOpenDrawing.Database
+            Dim db As Database = CurrentlyOpenDrawing.Database
                 Using AcadTrans As Transaction = db.TransactionManager.StartTransaction()
                     Dim blkTbl As BlockTable
                     blkTbl = AcadTrans.GetObject(db.BlockTableId, OpenMode.ForRead)
@@ -392,7 +391,6 @@ Public Module UKIESIGNER
                     AcadTrans.Commit()
                     blkTbl.Dispose()
                 End Using
-            End Using
         Catch
 
         End Try
@@ -406,11 +404,11 @@ Public Module UKIESIGNER
         Dim AcadEd As Editor
         AcadEd = CurrentlyOpenDrawing.Editor
 
-        Using db As Database = CurrentlyOpenDrawing.Database
+        Dim db As Database = CurrentlyOpenDrawing.Database
             Using AcadTrans As Transaction = db.TransactionManager.StartTransaction()
                 Dim PSR As PromptSelectionResult = AcadEd.SelectLast
                 Dim TmpSS As SelectionSet = PSR.Value
-                If TmpSS.Count > 0 Then
+                If TmpSS IsNot Nothing AndAlso TmpSS.Count > 0 Then
                     DeleteLastEntity = DeleteLastEntity + 1
                     Dim DBO As DBObject = AcadTrans.GetObject(TmpSS(0).ObjectId, OpenMode.ForWrite)
                     DBO.Erase()
@@ -419,7 +417,6 @@ Public Module UKIESIGNER
                 AcadTrans.Commit()
             End Using
 
-        End Using
     End Function
 
     ''' <summary>
@@ -428,7 +425,7 @@ Public Module UKIESIGNER
     Public Function DeleteBlockRefs(CurrentlyOpenDrawing As Document, BlockName As String, ModelSpace As Boolean) As Integer
         DeleteBlockRefs = 0
         Try
-            Using db As Database = CurrentlyOpenDrawing.Database
+            Dim db As Database = CurrentlyOpenDrawing.Database
                 Using AcadTrans As Transaction = db.TransactionManager.StartTransaction()
                     Dim TargetSpace As BlockTableRecord = Nothing
                     If ModelSpace Then
@@ -452,7 +449,6 @@ Public Module UKIESIGNER
                     AcadTrans.Commit()
                     TargetSpace.Dispose()
                 End Using
-            End Using
         Catch
 
         End Try
@@ -505,7 +501,7 @@ Public Module UKIESIGNER
             ' untouched.
             If OldTextLayer = NewTextLayer And OldBgLayer = NewBgLayer And OldBorLayer = NewBorLayer Then Exit Function 'no need to change layer in each entity
 
-            Using db As Database = CurrentlyOpenDrawing.Database
+            Dim db As Database = CurrentlyOpenDrawing.Database
                 CheckOrmakeLayer(NewTextLayer, db)
                 CheckOrmakeLayer(NewBgLayer, db)
                 CheckOrmakeLayer(NewBorLayer, db)
@@ -569,7 +565,6 @@ Public Module UKIESIGNER
                     AcadTrans.Commit()
                 End Using
 
-            End Using
 
         Catch
             ' Any failure lands here and the block's transaction is not committed, so its layer
@@ -626,11 +621,11 @@ Public Module UKIESIGNER
         Dim AcadEd As Editor
         AcadEd = CurrentlyOpenDrawing.Editor
 
-        Using db As Database = CurrentlyOpenDrawing.Database
+        Dim db As Database = CurrentlyOpenDrawing.Database
             Using AcadTrans As Transaction = db.TransactionManager.StartTransaction()
                 Dim PSR As PromptSelectionResult = AcadEd.SelectLast
                 Dim TmpSS As SelectionSet = PSR.Value
-                If TmpSS.Count > 0 Then
+                If TmpSS IsNot Nothing AndAlso TmpSS.Count > 0 Then
                     UpdateGraphicsInLastObect = UpdateGraphicsInLastObect + 1
                     Dim BR As BlockReference = DirectCast(AcadTrans.GetObject(TmpSS(0).ObjectId, OpenMode.ForWrite), BlockReference)
                     BR.RecordGraphicsModified(True)
@@ -640,7 +635,6 @@ Public Module UKIESIGNER
                 AcadTrans.Commit()
             End Using
 
-        End Using
     End Function
 
     ''' <summary>
@@ -649,7 +643,7 @@ Public Module UKIESIGNER
     ''' </summary>
     Public Function UpdateBlockReference(CurrentlyOpenDrawing As Document, BlockName As String, ModelSpace As Boolean) As Integer
         UpdateBlockReference = 0
-        Using db As Database = CurrentlyOpenDrawing.Database
+        Dim db As Database = CurrentlyOpenDrawing.Database
             Using AcadTrans As Transaction = db.TransactionManager.StartTransaction()
                 Dim TargetSpace As BlockTableRecord = Nothing
                 If ModelSpace Then
@@ -672,7 +666,6 @@ Public Module UKIESIGNER
                 TargetSpace.Dispose()
                 AcadTrans.Commit()
             End Using
-        End Using
     End Function
     ''' <summary>
     ''' Returns -1 and changes nothing when DeclaredSize equals InitialScale. Otherwise it scales
@@ -686,7 +679,7 @@ Public Module UKIESIGNER
             ScaleBlockRecord = DetermineScaleFactor(SignInformation, DeclaredSize)
         End If
 
-        Using db As Database = CurrentlyOpenDrawing.Database
+        Dim db As Database = CurrentlyOpenDrawing.Database
             Using AcadTrans As Transaction = db.TransactionManager.StartTransaction()
                 Using blkTbl As BlockTable = DirectCast(AcadTrans.GetObject(db.BlockTableId, OpenMode.ForRead, True), BlockTable)
                     For Each blkId As ObjectId In blkTbl
@@ -725,7 +718,6 @@ Public Module UKIESIGNER
                 End Using
                 AcadTrans.Commit()
             End Using
-        End Using
         Return ScaleBlockRecord
     End Function
     Public Sub InsertRemoteBlockIntoDrawing(CurrentlyOpenDrawing As Document, SignInformation As SignInfo, AcadEd As Editor, insertionPoint As Point3d, SelectedSize As String, DirectionalStyles As List(Of DirectionalStyle))
@@ -747,6 +739,7 @@ Public Module UKIESIGNER
             ' Uniformly scaled blocks take one scale answer at the -INSERTCONTENT prompt and other
             ' blocks take an X and a Y answer. The number of 1s must follow UniformScale, or the
             ' rotation value lands on the wrong prompt.
+            Try
             If SignInformation.UniformScale Then
                 AcadEd.Command("-INSERTCONTENT",
                SignInformation.Container,
@@ -765,8 +758,10 @@ Public Module UKIESIGNER
             End If
 
             '--------------------------Comment on FullName vs basename section of documentation---------------------
+            Finally
             Autodesk.AutoCAD.ApplicationServices.Core.Application.SetSystemVariable("attreq", CType(CurrentAttreq, Short))
             Autodesk.AutoCAD.ApplicationServices.Core.Application.SetSystemVariable("cmdecho", CType(CurrentCmdecho, Short))
+            End Try
 
             ' -INSERTCONTENT leaves both a definition and a reference, and only the definition is
             ' wanted. The newest entity, which is the reference it placed, is erased. Anything
@@ -813,7 +808,7 @@ Public Module UKIESIGNER
 
         ' The lock is needed to write to the drawing from a modeless window.
         Using CurrentlyOpenDrawing.LockDocument()
-            Using db As Database = CurrentlyOpenDrawing.Database()
+            Dim db As Database = CurrentlyOpenDrawing.Database()
                 Using AcadTrans As Transaction = CurrentlyOpenDrawing.TransactionManager.StartTransaction()
                     Using blkTbl As BlockTable = AcadTrans.GetObject(db.BlockTableId, OpenMode.ForRead)
                         Dim isFound As Boolean = False
@@ -860,7 +855,6 @@ Public Module UKIESIGNER
 
                     AcadTrans.Commit()
                 End Using
-            End Using
         End Using
         ' Repaints and pumps messages so the insert shows while the form keeps control.
         Autodesk.AutoCAD.ApplicationServices.Core.Application.UpdateScreen()
@@ -871,7 +865,7 @@ Public Module UKIESIGNER
     ''' Returns at once when the drawing already has it.
     ''' </summary>
     Public Sub InsertBlockRecordIntoDrawing(SignInformation As SignInfo, CurrentlyOpenDrawing As Document)
-        Using db As Database = CurrentlyOpenDrawing.Database()
+        Dim db As Database = CurrentlyOpenDrawing.Database()
             Using AcadTrans As Transaction = db.TransactionManager.StartTransaction()
                 Dim blkTbl As BlockTable = AcadTrans.GetObject(db.BlockTableId, OpenMode.ForRead)
                 Dim isFound As Boolean = False
@@ -901,21 +895,20 @@ Public Module UKIESIGNER
                     Next
                 End Using
             End Using
-        End Using
     End Sub
     ''' <summary>
     ''' Copies every model-space entity on LayerName from SourceDrawing into the active drawing's
     ''' model space. Replace lets source symbol records overwrite same-named ones in the target.
     ''' </summary>
     Public Sub WblockLayerIN(SourceDrawing As String, LayerName As String)
-        Dim sourceDb As Database = New Database(False, True) 'rmtDb
+        Using sourceDb As Database = New Database(False, True) 'rmtDb
         Dim sourceDbTrMgr As Autodesk.AutoCAD.DatabaseServices.TransactionManager = sourceDb.TransactionManager
         Dim currentDoc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
         Dim targetDb As Database = currentDoc.Database 'localDB
         Dim targetDbTrMgr As Autodesk.AutoCAD.DatabaseServices.TransactionManager = currentDoc.TransactionManager
         sourceDb.ReadDwgFile(SourceDrawing, FileShare.Read, True, "")
-        Dim AcadTrans As Transaction = sourceDbTrMgr.StartTransaction()
-        Dim targetTrans As Transaction = targetDbTrMgr.StartTransaction()
+        Using AcadTrans As Transaction = sourceDbTrMgr.StartTransaction()
+        Using targetTrans As Transaction = targetDbTrMgr.StartTransaction()
         Dim BTR As BlockTable = sourceDb.BlockTableId.GetObject(OpenMode.ForRead)
         Dim SDTR As BlockTableRecord = AcadTrans.GetObject(BTR(BlockTableRecord.ModelSpace), OpenMode.ForRead)
         Dim acBlkTbl As BlockTable = DirectCast(targetDb.BlockTableId.GetObject(OpenMode.ForWrite), BlockTable)
@@ -946,14 +939,13 @@ Public Module UKIESIGNER
 
         Dim idMap As New IdMapping
 
-        targetDb.WblockCloneObjects(idCol, acBlkTblRec.ObjectId, idMap, DuplicateRecordCloning.Replace, False)
+        sourceDb.WblockCloneObjects(idCol, acBlkTblRec.ObjectId, idMap, DuplicateRecordCloning.Replace, False)
         targetTrans.Commit()
 
-        targetTrans.Dispose()
-        targetDbTrMgr.Dispose()
-        AcadTrans.Dispose()
+        End Using
+        End Using
         sourceDbTrMgr.Dispose()
-        sourceDb.Dispose()
+        End Using
 
     End Sub
     ''' <summary>
@@ -971,7 +963,7 @@ Public Module UKIESIGNER
                 TryFindMe = BlockRecord.Name.Split(".")(0) & "." & Left(BlockRecord.Name.Split(".")(1), 1)
                 CompileData = ExtractData(SchDB, TryFindMe, BlockRecord)
             End If
-            If BlockRecord.Name.Contains("_") Then
+            If IsNothing(CompileData) AndAlso BlockRecord.Name.Contains("_") Then
                 TryFindMe = BlockRecord.Name.Split("_")(0)
                 CompileData = ExtractData(SchDB, TryFindMe, BlockRecord)
             End If

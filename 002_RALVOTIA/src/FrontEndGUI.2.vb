@@ -236,12 +236,11 @@ Partial Public Class FrontEndGUI
         Dim OldCountLocal As Integer = 0
         Dim ThreshWarn As String                'String of warning if needed.
 
-        Using db As Autodesk.AutoCAD.DatabaseServices.Database = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
+        Dim db As Autodesk.AutoCAD.DatabaseServices.Database = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
             ' A second argument of False counts the Uniclass 2015 layers and True counts the GG184
             ' ones, going by how the counts are used in the warnings below.
             NewCountLocal = QuickStandardCheck(db, False)
             OldCountLocal = QuickStandardCheck(db, True)
-        End Using
         ' Side database with no default objects, read straight from the template path in Tag and
         ' released at End Using.
         Using db2 As New Autodesk.AutoCAD.DatabaseServices.Database(False, False)
@@ -309,7 +308,7 @@ Partial Public Class FrontEndGUI
 
                         If prop.Name.Contains("Application") Or
                                                     prop.Name.Contains("Document") Then
-                            Return
+                            Continue For
                         End If
                         ' A getter that throws or returns Nothing ends up as "NULL", because
                         ' calling GetType on Nothing is caught below.
@@ -345,7 +344,7 @@ Partial Public Class FrontEndGUI
 
     ''' <summary>
     ''' Walks a styles root recursively. Collection-typed properties are listed, and properties
-    ''' whose type name contains "root" are walked into.
+    ''' whose type name contains "Root" are walked into.
     ''' </summary>
     Public Sub ListRoot(acaddoc As Autodesk.AutoCAD.ApplicationServices.Document, ByVal root As Object, ByRef SL As ArrayList)
         Dim objectType As Type = root.GetType
@@ -358,7 +357,7 @@ Partial Public Class FrontEndGUI
             If (pf.PropertyType.ToString.Contains("Collection")) Then
                 acaddoc.Editor.WriteMessage("Found collection: " + pf.Name + vbCrLf)
                 ListCollection(acaddoc, objectType, pf, root, SL)
-            ElseIf (pf.PropertyType.ToString.Contains("root")) Then
+            ElseIf (pf.PropertyType.ToString.Contains("Root")) Then
                 Dim params() As Object = Nothing
                 Dim subobject As Object = objectType.InvokeMember(pf.Name, BindingFlags.GetProperty, Nothing, root, params)
                 acaddoc.Editor.WriteMessage("do i ever get here ??? " + pf.Name + vbCrLf)
@@ -426,7 +425,7 @@ Partial Public Class FrontEndGUI
 
     ''' <summary>
     ''' The HTML goes to a temporary path first and is then converted to the chosen report file. Any
-    ''' failure returns quietly, and the report is opened only on success.
+    ''' failure is shown in a message box, and the report is opened only on success.
     ''' </summary>
     Public Sub CreateReports(ReportList As List(Of KeyValuePair(Of KeyValuePair(Of String, String), KeyValuePair(Of String, Boolean))), Unmolested As List(Of String), UniclassBefore As Boolean, UniclassAfter As Boolean)
         Try
@@ -434,6 +433,7 @@ Partial Public Class FrontEndGUI
             WriteHtmlReport(tempHtmlPath, ReportList, Unmolested, UniclassBefore, UniclassAfter)
             ReportConverter.GenerateReportFileFromHTML(tempHtmlPath, Me.TextBoxReportName.Text, ReportConverter.FileType.Excel)
         Catch ex As Exception
+            MsgBox("Unable to create the report: " & ex.Message, MsgBoxStyle.Exclamation, "UKIE Country Kit")
             Return
         End Try
         OpenFileByDefaultBrowser(Me.TextBoxReportName.Text)

@@ -73,7 +73,7 @@ Partial Public Class FrontEndGUI
         If TextBoxReportName.Text <> "" Then
             Dim Path As String = System.IO.Path.GetDirectoryName(TextBoxReportName.Text)
             Dim FileName As String = System.IO.Path.GetFileNameWithoutExtension(TextBoxReportName.Text)
-            TextBoxReportName.Text = Path + "\" + FileName + "." + Ext
+            TextBoxReportName.Text = If(Path = "", "", Path + "\") + FileName + "." + Ext
             ' The Tag keeps the bare file name, with no folder or extension.
             TextBoxReportName.Tag = FileName
 

@@ -24,6 +24,8 @@ Partial Public Class FrontEndGUI
 
         'extract information from fields
         pm.SetLimit(160000) 'this maybe too high
+        ' Every way out of the steps below, an early Exit Sub included, stops the meter.
+        Try
         Dim UseGG184 As Boolean = Me.RadioButtonGG184.Checked
         Dim StandardUsed As String = If(UseGG184, "GG184", "Uniclass")
         Dim RouteBList As New List(Of String)
@@ -499,8 +501,10 @@ Partial Public Class FrontEndGUI
             Next
             CurrentDoc.Editor.WriteMessage(vbLf & "-^-^-^-^--IMPORTANT ERRORS--^-^-^-^-")
         End If
+        Finally
         pm.Stop()
         pm.Dispose()
+        End Try
     End Sub
 
 End Class

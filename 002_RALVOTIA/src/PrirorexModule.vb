@@ -177,7 +177,7 @@ Module PrirorexModule
                 Total += 1
 
                 For Each entry As String In FileLines
-                    If FindCol(entry, 1) = ltr.Handle.Value.ToString And FindCol(entry, SYSATIXYear - 2014) = ltr.Name Then Match += 1
+                    If FindCol(entry, 0, False) = ltr.Handle.Value.ToString And FindCol(entry, SYSATIXYear - 2014) = ltr.Name Then Match += 1
                 Next
 
             Next
@@ -302,7 +302,7 @@ Module PrirorexModule
                 total += 1
                 For post As Integer = 1 To UKIEresults.Length - 1
                     For thing As Integer = 1 To fields.Length - 1
-                        If Not ltr.Handle.Value.ToString = Mid(FindCol(UKIEresults(post), 0), 2) Then Continue For
+                        If Not ltr.Handle.Value.ToString = FindCol(UKIEresults(post), 0, False) Then Continue For
                         If Not ltr.Name = FindCol(UKIEresults(post), thing, True) Then Continue For
                         count(thing) += 1
                     Next
@@ -345,7 +345,7 @@ Module PrirorexModule
         ElseIf PresentStart = Len(cArray) Then
             Return PassLine & ReplacementValue
         Else
-            Return Strings.Left(PassLine, PreviousStart - 1) & ReplacementValue & Mid(PassLine, PresentStart - 1)
+            Return Strings.Left(PassLine, PresentStart - 1) & ReplacementValue & Mid(PassLine, InStr(PresentStart, cArray, ","))
         End If
     End Function
     Function FindLayerFilter(filter As LayerFilter, name As String) As LayerFilter
@@ -469,10 +469,10 @@ Module PrirorexModule
                     If Not oldName = RemoteLayer.LineTypeName Then
                         Using LineTypeTable As LinetypeTable = CurrentTransaction.GetObject(CurrentDb.LinetypeTableId, OpenMode.ForRead)
                             '  Check to see if LT is loaded
-                            If Not LineTypeTable.Has(oldName) Then
+                            If Not LineTypeTable.Has(RemoteLayer.LineTypeName) Then
                                 If Not pLoadLineTypes Then problem = "Layer: '" & RemoteLayer.Name & "' did not set linetype '" & RemoteLayer.LineTypeName & "'"
                             End If
-                            If LineTypeTable.Has(oldName) Then
+                            If LineTypeTable.Has(RemoteLayer.LineTypeName) Then
                                 For Each ltObjectId As ObjectId In LineTypeTable
                                     Using ltr As LinetypeTableRecord = CurrentTransaction.GetObject(ltObjectId, OpenMode.ForRead)
                                         If ltr.Name = RemoteLayer.LineTypeName Then
@@ -526,6 +526,8 @@ Module PrirorexModule
                                 RemoteLayerName = "R-Pr2076-M-Turnouts"
                             End If
                         Catch
+                            localLayername = ""
+                            RemoteLayerName = ""
                             PassED.WriteMessage(vbLf &
                    "Info: target is missing: '" & t.ToString & "' object default.")
                         End Try
@@ -599,7 +601,7 @@ Module PrirorexModule
     End Function
 
     Sub DeleteFilterTree(ByRef LocalTree As LayerFilterTree, ByRef LocalLF As LayerFilter, ByRef RemoteFilterCollection As LayerFilterCollection, ByRef dCounter As Integer)
-        For Each LocalNestedFilter As LayerFilter In LocalLF.NestedFilters
+        For Each LocalNestedFilter As LayerFilter In LocalLF.NestedFilters.Cast(Of LayerFilter).ToList()
             Dim pass As Boolean = False
             For Each RemoteNetstedFilter As LayerFilter In RemoteFilterCollection
                 If LocalNestedFilter.Name = RemoteNetstedFilter.Name Then

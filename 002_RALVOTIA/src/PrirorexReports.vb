@@ -117,7 +117,7 @@ Public Class PrirorexReports
         ' holds the pre-change layers.
         If WasProccessed = True Then
             Dim count = 0
-            Using db As Database = Acaddoc.Database
+            Dim db As Database = Acaddoc.Database
                 Using LayerTransaction As Transaction = db.TransactionManager.StartTransaction
                     Using Ltr As LayerTable = LayerTransaction.GetObject(db.LayerTableId, OpenMode.ForRead)
                         ' Every entry the LayerTable enumerator yields is counted, whatever its
@@ -127,12 +127,12 @@ Public Class PrirorexReports
                         Next
                     End Using
                 End Using
-            End Using
+            oHtmlWriter.TrEnd()
             oHtmlWriter.TrBegin()
             oHtmlWriter.RenderTd("Actual final layer count [" & count & "]")
         End If
-        ' This closes the row begun before the calculated count. It sits outside the If, so the
-        ' row is also closed when nothing was processed.
+        ' This closes the last row begun, the actual count's or, when nothing was processed, the
+        ' calculated count's.
         oHtmlWriter.TrEnd()
         ' The compliance rows are left out when the standard is "Unknown", in any letter case.
         If TargetStandard <> "Unknown" Then
@@ -491,13 +491,12 @@ Public Class PrirorexReports
                         Exit For
                     End If
                 Next
-                oHtmlWriter.RenderTd(reasons)
 
-                ' When nothing bracketed is found, the reason cell is left empty. The marker is
-                ' then written as a further cell after it.
+                ' When nothing bracketed is found, the reason cell holds the marker.
                 If foundi = False Then
-                    oHtmlWriter.RenderTd("Error: " & "[" & "UnknownReason" & "]")
+                    reasons = "Error: " & "[" & "UnknownReason" & "]"
                 End If
+                oHtmlWriter.RenderTd(reasons)
                 oHtmlWriter.TrEnd()
             Next
             oHtmlWriter.TableEnd()

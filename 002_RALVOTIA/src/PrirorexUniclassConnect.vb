@@ -248,7 +248,7 @@ Module PrirorexUniclassConnect
         Dim Result As KeyValuePair(Of Boolean, String)
 
         Dim Culprits As String = Nothing
-        If Not Left(description, 1) = Left(description, 1).ToUpper And ConsiderCase Then 'first character of description should be capitalized unless it is numeric
+        If Not String.Equals(Left(description, 1), Left(description, 1).ToUpper) And ConsiderCase Then 'first character of description should be capitalized unless it is numeric
             Result = New KeyValuePair(Of Boolean, String)(False, "FirstDescriptionCharacterShouldBeUpperCase")
             Return Result
         End If
@@ -275,7 +275,7 @@ Module PrirorexUniclassConnect
         End If
 
 
-        For counter As Integer = 1 To Len(description) - 1 Step 1
+        For counter As Integer = 1 To Len(description) Step 1
             Dim ctest As String = Mid(description, counter, 1)
             If Not PrirorexModule.IsCharAlphaNumeric(ctest, False, True) And Not ctest = "_" Then
                 Culprits &= ctest
@@ -850,7 +850,7 @@ Module PrirorexUniclassConnect
             Dim Terminator As Boolean = False
 
             ' Walks the notation in three-character steps from position 6. Each group must be two
-            ' digits and an underscore, and a group ending in "-" closes the notation. For
+            ' digits and an underscore, or two digits and the "-" that closes the notation. For
             ' "A-Ss_25_10-M_Walls" the segments are "25_" then "10-", leaving Fragmentor at 12,
             ' the first presentation character. A segment cut short by the end of the name ends in
             ' neither "-" nor "_" and fails, so the loop cannot run past the name.
@@ -859,8 +859,8 @@ Module PrirorexUniclassConnect
 
                 If Right(Segment, 1) = "-" Then
                     Terminator = True
-                Else
-                    If Right(Segment, 1) = "_" Then
+                End If
+                    If Right(Segment, 1) = "_" Or Terminator Then
                         Dim Classification As Integer = 0
                         If Not Integer.TryParse(Left(Segment, 2), Classification) Then
                             Compliance = New KeyValuePair(Of Boolean, String)(False, "ChildShouldBeNumeric'" & Left(Segment, 2) & "'")
@@ -870,7 +870,6 @@ Module PrirorexUniclassConnect
                         Compliance = New KeyValuePair(Of Boolean, String)(False, "ChildRefNotTerminatedCorrectly'" & Right(Segment, 1) & "'")
                         Return Compliance
                     End If
-                End If
                 Fragmentor += 3
             Loop
 
@@ -995,7 +994,7 @@ Module PrirorexUniclassConnect
         ' The tree lookup always ignores case, so ConsiderCase applies only to the two-letter role
         ' code. The lookup searches UniclassTables, which must already hold the role's table;
         ' otherwise the notation is reported as not found.
-        If IsCompliant(CheckNotificationByTable(NotationEx, GG184, False)) Then
+        If NotationEx IsNot Nothing AndAlso IsCompliant(CheckNotificationByTable(NotationEx, GG184, False)) Then
 
             Return Nothing
 
@@ -1191,7 +1190,7 @@ Module PrirorexUniclassConnect
                     writer.Close()
                 Else
 
-                    MsgBox("Unable to contact NBS website", MsgBoxStyle.Exclamation, "UKIE Layer Tool")
+                    If Not supresserrormessages Then MsgBox("Unable to contact NBS website", MsgBoxStyle.Exclamation, "UKIE Layer Tool")
                     Return Nothing
                 End If
             End If
@@ -1212,9 +1211,9 @@ Module PrirorexUniclassConnect
                     End If
                 End If
 
-                Dim reader As New System.IO.StreamReader(RoleFileName)
+                Using reader As New System.IO.StreamReader(RoleFileName)
                 ImportedFromXML = Serializer.Deserialize(reader)
-                reader.Close()
+                End Using
 
             Catch
 
@@ -1279,6 +1278,7 @@ PostTotal:
 
     Public Async Function CheckNotification(Notification As String) As Task(Of KeyValuePair(Of Boolean, String))
         Dim client As HttpResponseMessage = Await CallApiAsync("Definitions/uniclass2015/" & Notification & "/1")
+        If client Is Nothing Then Return New KeyValuePair(Of Boolean, String)(False, Nothing)
         If client.IsSuccessStatusCode Then
             Dim data As String = CStr(Await client.Content.ReadAsStringAsync())
             Return New KeyValuePair(Of Boolean, String)(True, data)
@@ -1324,7 +1324,7 @@ PostTotal:
                     Dim ApiQuery As KeyValuePair(Of Boolean, String) = Await CheckNotification(Notation)
                     If ApiQuery.Key Then
                         Dim client As HttpResponseMessage = Await CallApiAsync("Definitions/uniclass2015/" & Notation & "/1", UniclassHTTPClient)
-                        If client.IsSuccessStatusCode Then
+                        If client IsNot Nothing AndAlso client.IsSuccessStatusCode Then
                             Dim data As String = CStr(Await client.Content.ReadAsStringAsync())
                             Dim CurrentNode As ClassificationNode = JsonConvert.DeserializeObject(Of ClassificationNode)(data)
 
@@ -1333,13 +1333,15 @@ PostTotal:
                             PossibleTree.Add(New KeyValuePair(Of String, String)(CurrentNode.Notation, CurrentNode.Title))
                             Dim clientAnc As HttpResponseMessage = Await CallApiAsync("Definitions/uniclass2015/ancestors/" & Notation, UniclassHTTPClient)
 
-
+                            ' Without an answer from the ancestors request the tree holds the node alone.
+                            If clientAnc IsNot Nothing AndAlso clientAnc.IsSuccessStatusCode Then
                             Dim dataAnc As String = CStr(Await clientAnc.Content.ReadAsStringAsync())
                             Dim LClass As List(Of ClassificationNode) = JsonConvert.DeserializeObject(Of List(Of ClassificationNode))(dataAnc)
 
                             For Each ancestor As ClassificationNode In LClass
                                 PossibleTree.Add(New KeyValuePair(Of String, String)(ancestor.Notation, ancestor.Title))
                             Next
+                            End If
 
                             Compliant.Add(New LayerCompliance(CADlayername, True, PossibleTree))
                         Else

@@ -13,11 +13,10 @@ Public Class UniclassChecker
         Dim Adoc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
         Dim UniclassChecklocal As Integer = 0
         Dim UniclassCheckNBS As Integer = 0
-        Using dbcurrent As Database = Adoc.Database
+        Dim dbcurrent As Database = Adoc.Database
             'get quick score for current dwg
             UniclassChecklocal = PrirorexModule.QuickStandardCheck(dbcurrent, False)
             UniclassCheckNBS = PrirorexModule.QuickStandardCheck(dbcurrent, True)
-        End Using
         ' Both quick scores below 10 give no recommendation and fall back to Uniclass. A tie at 10
         ' or more also goes to Uniclass, since the check below uses >=.
         If UniclassChecklocal < 10 And UniclassCheckNBS < 10 Then
@@ -135,7 +134,7 @@ Public Class UniclassChecker
         Dim useGG184 As Boolean = RadioButtonGG184.Checked
 
         Dim Adoc As Document = Core.Application.DocumentManager.MdiActiveDocument
-        Using dbcurrent As Database = Adoc.Database
+        Dim dbcurrent As Database = Adoc.Database
             Dim LayerTableCon = Await PrirorexUniclassConnect.Createtables(dbcurrent, CheckBoxNBSTables.Checked, False, useGG184)
             ' The shared table field is set here so that the report writers below can use it.
             PrirorexUniclassConnect.UniclassTables = LayerTableCon
@@ -234,7 +233,6 @@ Public Class UniclassChecker
                 'open the converted file
                 ReportUtilities.OpenFileByDefaultBrowser(TextBoxReportName.Text)
             End If
-        End Using
     End Sub
 
     Private Async Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click

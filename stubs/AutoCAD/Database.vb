@@ -386,15 +386,16 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         ''' <summary>
-        ''' Copies the objects into the owner's database, whichever database this call is made on:
-        ''' block definitions into a block table, entities into a block table record. The layers,
-        ''' text styles and block definitions that the copies use come along when missing, or are
-        ''' overwritten under Replace.
+        ''' Copies objects of this database (an id of another database throws WrongDatabase) into the
+        ''' owner's database: block definitions into a block table, entities into a block table
+        ''' record. The layers, text styles and block definitions that the copies use come along when
+        ''' missing, or are overwritten under Replace.
         ''' </summary>
         Public Sub WblockCloneObjects(ids As ObjectIdCollection, ownerId As ObjectId, mapping As IdMapping, cloning As DuplicateRecordCloning, deferTranslation As Boolean)
             Dim target = ownerId.Database
             Dim owner = target.Lookup(ownerId.HandleValue)
             For Each id As ObjectId In ids
+                If id.Database IsNot Me Then Throw New Runtime.Exception(ErrorStatus.WrongDatabase)
                 If mapping.Map.ContainsKey(id) Then Continue For
                 Dim source = id.Database.Lookup(id.HandleValue)
                 If TypeOf source Is BlockTableRecord Then
@@ -477,8 +478,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return copy.ObjectId
         End Function
 
+        ''' <summary>A disposed database, or one whose transaction manager is disposed, starts no transaction.</summary>
+        Friend Disposed As Boolean
         Public Sub Dispose() Implements IDisposable.Dispose
-            ' Frees nothing: a document's database stays usable after a Using block ends.
+            Disposed = True
         End Sub
     End Class
 
@@ -488,7 +491,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub New(db As Database)
             _db = db
         End Sub
+        Private _disposed As Boolean
         Public Function StartTransaction() As Transaction
+            If _db.Disposed OrElse _disposed Then Throw New ObjectDisposedException("Database")
             Dim t As New Transaction(_db)
             _db.Transactions.Add(t)
             Return t
@@ -499,7 +504,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
         Public Sub Dispose() Implements IDisposable.Dispose
-            ' Frees nothing, as for the database it belongs to.
+            _disposed = True
         End Sub
     End Class
 

@@ -17,7 +17,7 @@ Namespace Autodesk.AutoCAD.LayerManager
         End Function
     End Class
 
-    ''' <summary>Enumerates a copy of its list, so a filter may be removed during enumeration.</summary>
+    ''' <summary>Enumerates its list itself, so removing a filter during enumeration throws.</summary>
     Public Class LayerFilterCollection
         Implements IEnumerable
         Private ReadOnly _filters As New List(Of LayerFilter)
@@ -33,7 +33,7 @@ Namespace Autodesk.AutoCAD.LayerManager
             End Get
         End Property
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _filters.ToList().GetEnumerator()
+            Return _filters.GetEnumerator()
         End Function
     End Class
 

@@ -64,6 +64,7 @@ Namespace Autodesk.AutoCAD.Runtime
         InvalidInput
         DuplicateRecordName
         WasErased
+        WrongDatabase
     End Enum
 
     Public Class Exception
