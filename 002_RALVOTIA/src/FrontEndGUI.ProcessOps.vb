@@ -28,7 +28,7 @@ Partial Public Class FrontEndGUI
         Try
         Dim UseGG184 As Boolean = Me.RadioButtonGG184.Checked
         Dim StandardUsed As String = If(UseGG184, "GG184", "Uniclass")
-        Dim RouteBList As New List(Of String)
+        Dim UnmolestedLayerNames As New List(Of String)
 
         'define storage lists
         Dim AllRenamedLayers As New List(Of KeyValuePair(Of String, String))
@@ -38,10 +38,10 @@ Partial Public Class FrontEndGUI
         Dim NewAddedBasedOnObjectDefault As New List(Of KeyValuePair(Of String, String))
         Dim ObjectDefaults As New List(Of xObjectDefault)
         Dim PropLegacy As New List(Of KeyValuePair(Of String, String))
-        Dim ListGG185 As New List(Of KeyValuePair(Of String, String))
+        Dim ListGG184 As New List(Of KeyValuePair(Of String, String))
         Dim PropConverted As New List(Of KeyValuePair(Of ObjectId, String))
         Dim PreviouslyUpdatedLayers As New List(Of KeyValuePair(Of String, String))
-        Dim LayerTranslationErrors As Integer = 0
+        Dim MappingTableMatches As Integer = 0
         Dim ReportEvents As New List(Of KeyValuePair(Of KeyValuePair(Of String, String), KeyValuePair(Of String, Boolean)))
 
         'Get Template information
@@ -75,7 +75,7 @@ Partial Public Class FrontEndGUI
         Dim CountLayers As Integer = 0
         Dim CountCompliant As Integer = 0
         Dim CountNonCompliant As Integer = 0
-        Dim F1_ReportFailures As New List(Of String)
+        Dim ReportFailures As New List(Of String)
         'count the number of local layers before processing
         Try
             Dim nonCompliantList As New List(Of String)
@@ -135,13 +135,13 @@ Partial Public Class FrontEndGUI
                     ' follows.
                     DBTemplate.ReadDwgFile(TextBoxTemplate.Tag, IO.FileShare.Read, True, "")
                 Catch
-                    F1_ReportFailures.Add("Error: Something prevented '" & TextBoxTemplate.Tag & "' from being read")
+                    ReportFailures.Add("Error: Something prevented '" & TextBoxTemplate.Tag & "' from being read")
                 End Try
 
                 Template = DWGLayerClass(DBTemplate, UseGG184)
                 If Template.Count = 0 Then
-                    F1_ReportFailures.Add("Error: No layers found in the template file. Please check the file is a valid AutoCAD drawing or template")
-                    F1_ReportFailures.Add("       Full Path To Template : '" & TextBoxTemplate.Tag & "'")
+                    ReportFailures.Add("Error: No layers found in the template file. Please check the file is a valid AutoCAD drawing or template")
+                    ReportFailures.Add("       Full Path To Template : '" & TextBoxTemplate.Tag & "'")
                 End If
                 ObjectDefaults = ObjectLayerNames(db, DBTemplate, CurrentDoc.Editor, UseGG184)
                 Dim TemplateMeasurement As String = DBTemplate.Measurement.ToString
@@ -159,33 +159,32 @@ Partial Public Class FrontEndGUI
                             Exit Sub
                     End Select
                 End If
-            Catch : F1_ReportFailures.Add("Error: Something went wrong gathering information from the template file (Step 2)")
+            Catch : ReportFailures.Add("Error: Something went wrong gathering information from the template file (Step 2)")
             End Try
             ProgressUp(pm, 10000)
 
             Try
                 'This is the bit that promotes UKIE compatibility and the new naming conventions. It matches layers based on the handle 
-                LayerTranslationErrors = PrecountTableMatches(CurrentDoc, FindReplace)
-                ' LayerTranslationErrors holds the number of layers that matched the mapping
-                ' table. With 99 matches the user is asked whether to continue, and with 100 or
-                ' more processing goes on silently.
-                If LayerTranslationErrors < 100 Then 'The threshold of 100 may need to be adjusted. 
-                    Select Case MsgBox($"The current drawing was not based on a previous UKIE Template. {vbCr}{vbCr}(info: {LayerTranslationErrors} layers matched criteria). {vbCr}{vbCr}Processing can proceed, but results maybe inconsistant. Are you sure that you wish to continue?", MsgBoxStyle.YesNo, "Continue Processing")
+                MappingTableMatches = PrecountTableMatches(CurrentDoc, FindReplace)
+                ' With 99 matches the user is asked whether to continue, and with 100 or more
+                ' processing goes on silently.
+                If MappingTableMatches < 100 Then 'The threshold of 100 may need to be adjusted. 
+                    Select Case MsgBox($"The current drawing was not based on a previous UKIE Template. {vbCr}{vbCr}(info: {MappingTableMatches} layers matched criteria). {vbCr}{vbCr}Processing can proceed, but results maybe inconsistant. Are you sure that you wish to continue?", MsgBoxStyle.YesNo, "Continue Processing")
                         Case MsgBoxResult.Yes
                         Case MsgBoxResult.No
                             Me.Close()
                             Exit Sub
                     End Select
                 End If
-                CurrentDoc.Editor.WriteMessage(vbLf & "Info: " & LayerTranslationErrors & " are UKIE compatible")
+                CurrentDoc.Editor.WriteMessage(vbLf & "Info: " & MappingTableMatches & " are UKIE compatible")
 
             Catch
-                F1_ReportFailures.Add("Error: Something went wrong building the layer mapping table (Step 3)")
+                ReportFailures.Add("Error: Something went wrong building the layer mapping table (Step 3)")
             End Try
 
             ProgressUp(pm, 10000)
 
-            ' Each step has its own Try, so a failure is recorded in F1_ReportFailures and the
+            ' Each step has its own Try, so a failure is recorded in ReportFailures and the
             ' next step still runs with whatever earlier steps produced.
             Try
                 If Me.CheckBoxRenameByHandleMatch.Checked = True Then
@@ -200,7 +199,7 @@ Partial Public Class FrontEndGUI
                         ReportEvents.AddRange(ProcessLayers(CurrentDoc, "Safe Handle Match", RenamedBasedOnHandleMatch, Template, Me.CheckBoxUpdateLayerProperties.Checked))
                     End If
                 End If
-            Catch : F1_ReportFailures.Add("Error: Something went wrong renaming layers by handle match (Step 4)")
+            Catch : ReportFailures.Add("Error: Something went wrong renaming layers by handle match (Step 4)")
             End Try
             ProgressUp(pm, 10000)
 
@@ -214,7 +213,7 @@ Partial Public Class FrontEndGUI
                         ReportEvents.AddRange(ProcessLayers(CurrentDoc, "Matching to new Object Defaults", RenamedbySupport, Template, Me.CheckBoxUpdateLayerProperties.Checked))
                     End If
                 End If
-            Catch : F1_ReportFailures.Add("Error: Something went wrong renaming layers by Object Default match (Step 5)")
+            Catch : ReportFailures.Add("Error: Something went wrong renaming layers by Object Default match (Step 5)")
             End Try
             ProgressUp(pm, 10000)
 
@@ -228,7 +227,7 @@ Partial Public Class FrontEndGUI
                         ReportEvents.AddRange(ProcessLayers(CurrentDoc, "New Layer found in target", NewAddedLayers, Template, Me.CheckBoxUpdateLayerProperties.Checked))
                     End If
                 End If
-            Catch : F1_ReportFailures.Add("Error: Something went wrong adding missing layers (Step 6)")
+            Catch : ReportFailures.Add("Error: Something went wrong adding missing layers (Step 6)")
             End Try
             ProgressUp(pm, 10000)
 
@@ -242,18 +241,18 @@ Partial Public Class FrontEndGUI
                         ReportEvents.AddRange(ProcessLayers(CurrentDoc, "Missing Object Default Layer", NewAddedBasedOnObjectDefault, Template, Me.CheckBoxUpdateLayerProperties.Checked))
                     End If
                 End If
-            Catch : F1_ReportFailures.Add("Error: Something went wrong adding missing layers from Object Defaults (Step 7)")
+            Catch : ReportFailures.Add("Error: Something went wrong adding missing layers from Object Defaults (Step 7)")
             End Try
             ProgressUp(pm, 10000)
 
             Try
-                ' RouteBList is rebuilt before each later step because AllRenamedLayers has grown
-                ' since the last call. The value built in step 14 is the one used in the final
-                ' totals.
-                RouteBList = FindUnmolestedLayerNames(CurrentDoc, AllRenamedLayers, Not DoUpdates)
+                ' UnmolestedLayerNames is rebuilt before each later step because AllRenamedLayers
+                ' has grown since the last call. The value built in step 14 is the one used in
+                ' the final totals.
+                UnmolestedLayerNames = FindUnmolestedLayerNames(CurrentDoc, AllRenamedLayers, Not DoUpdates)
                 'Renames layers that have an additional text string defined
                 If Me.CheckBoxUpdateLayerMods.Checked = True Then
-                    PreviouslyUpdatedLayers.AddRange(UpdateLayersThatHaveBeenModified(CurrentDoc, FindReplace, RouteBList, ObjectDefaults, AllRenamedLayers))
+                    PreviouslyUpdatedLayers.AddRange(UpdateLayersThatHaveBeenModified(CurrentDoc, FindReplace, UnmolestedLayerNames, ObjectDefaults, AllRenamedLayers))
 
                     CurrentDoc.Editor.WriteMessage(vbLf & "Info: " & PreviouslyUpdatedLayers.Count & " layers that" & UpdateMessage & "identified as modified variants" & UpdateMessage & "updated" & vbCrLf)
                     AllRenamedLayers.AddRange(PreviouslyUpdatedLayers)
@@ -263,7 +262,7 @@ Partial Public Class FrontEndGUI
 
                     End If
                 End If
-            Catch : F1_ReportFailures.Add("Error: Something went wrong updating layers identified as modified (Step 8)")
+            Catch : ReportFailures.Add("Error: Something went wrong updating layers identified as modified (Step 8)")
             End Try
             ProgressUp(pm, 10000)
 
@@ -281,13 +280,13 @@ Partial Public Class FrontEndGUI
                 Else
                     ProgressUp(pm, 10000)
                 End If
-            Catch : F1_ReportFailures.Add("Error: Something went wrong updating Object Defaults (Step 9)")
+            Catch : ReportFailures.Add("Error: Something went wrong updating Object Defaults (Step 9)")
             End Try
 
             Try
                 'Updates old Legacy Layers
-                RouteBList = FindUnmolestedLayerNames(CurrentDoc, AllRenamedLayers, Not DoUpdates)
-                For Each LayerName As String In RouteBList
+                UnmolestedLayerNames = FindUnmolestedLayerNames(CurrentDoc, AllRenamedLayers, Not DoUpdates)
+                For Each LayerName As String In UnmolestedLayerNames
                     Dim replacement = LegacyReplacement(CurrentDoc, LayerName, FindReplace, UseGG184)
                     ' A Nothing key means no legacy replacement was found for the layer.
                     If IsNothing(replacement.Key) = False Then
@@ -300,45 +299,45 @@ Partial Public Class FrontEndGUI
                 If DoUpdates = True Then
                     ReportEvents.AddRange(ProcessLayers(CurrentDoc, "Layers identified as Legacy", PropLegacy, Template, Me.CheckBoxUpdateLayerProperties.Checked))
                 End If
-            Catch : F1_ReportFailures.Add("Error: Something went wrong updating legacy layers (Step 10)")
+            Catch : ReportFailures.Add("Error: Something went wrong updating legacy layers (Step 10)")
             End Try
             ProgressUp(pm, 10000)
 
             Try
-                RouteBList = FindUnmolestedLayerNames(CurrentDoc, AllRenamedLayers, Not DoUpdates)
+                UnmolestedLayerNames = FindUnmolestedLayerNames(CurrentDoc, AllRenamedLayers, Not DoUpdates)
                 If Me.CheckBoxChangeEntities.Checked = True Then
                     'update entities
-                    PropConverted = FindEntitiesThatMatchOldObjectdefaults(CurrentDoc, ObjectDefaults, RouteBList)
+                    PropConverted = FindEntitiesThatMatchOldObjectdefaults(CurrentDoc, ObjectDefaults, UnmolestedLayerNames)
                     CurrentDoc.Editor.WriteMessage(vbLf & "Info: " & PropConverted.Count & " drawing entities" & UpdateMessage & "updated to match the Layer name specified in the new Object defaults" & vbCrLf)
                 End If
-                Dim ECL As New List(Of KeyValuePair(Of ObjectId, KeyValuePair(Of String, Boolean)))
+                Dim EntityChanges As New List(Of KeyValuePair(Of ObjectId, KeyValuePair(Of String, Boolean)))
                 If DoUpdates = True Then
-                    ECL.AddRange(RatifyEnititychanges(CurrentDoc, PropConverted))
+                    EntityChanges.AddRange(RatifyEnititychanges(CurrentDoc, PropConverted))
                 End If
-            Catch : F1_ReportFailures.Add("Error: Something went wrong updating entities (Step 11)")
+            Catch : ReportFailures.Add("Error: Something went wrong updating entities (Step 11)")
             End Try
 
         End Using
 
         ProgressUp(pm, 10000)
         Try
-            RouteBList = FindUnmolestedLayerNames(CurrentDoc, AllRenamedLayers, Not DoUpdates)
+            UnmolestedLayerNames = FindUnmolestedLayerNames(CurrentDoc, AllRenamedLayers, Not DoUpdates)
             ' This checkbox is separate from RadioButtonGG184, so the conversion can run whichever
             ' standard is selected.
             If Me.CheckBoxGG184.Checked = True Then
-                For Each item In RouteBList
+                For Each item In UnmolestedLayerNames
                     Dim CheckResult As KeyValuePair(Of Boolean, String) = Convert2GG184(item, False, True)
                     If CheckResult.Key = True Then
-                        ListGG185.Add(New KeyValuePair(Of String, String)(item, CheckResult.Value))
+                        ListGG184.Add(New KeyValuePair(Of String, String)(item, CheckResult.Value))
                     End If
                 Next
-                AllRenamedLayers.AddRange(ListGG185)
-                CurrentDoc.Editor.WriteMessage(vbLf & "Info: " & ListGG185.Count & " layers" & UpdateMessage & "updated as conversion to GG184 was possible")
+                AllRenamedLayers.AddRange(ListGG184)
+                CurrentDoc.Editor.WriteMessage(vbLf & "Info: " & ListGG184.Count & " layers" & UpdateMessage & "updated as conversion to GG184 was possible")
                 If DoUpdates = True Then
-                    ReportEvents.AddRange(ProcessLayers(CurrentDoc, "Unreconciled Uniclass layers that were converted to GG185", ListGG185, Template, Me.CheckBoxUpdateLayerProperties.Checked))
+                    ReportEvents.AddRange(ProcessLayers(CurrentDoc, "Unreconciled Uniclass layers that were converted to GG185", ListGG184, Template, Me.CheckBoxUpdateLayerProperties.Checked))
                 End If
             End If
-        Catch : F1_ReportFailures.Add("Error: Something went wrong attempting to convert rouge layers to GG184 (Step 12)")
+        Catch : ReportFailures.Add("Error: Something went wrong attempting to convert rouge layers to GG184 (Step 12)")
         End Try
 
         ProgressUp(pm, 10000)
@@ -383,7 +382,7 @@ Partial Public Class FrontEndGUI
                 CurrentDoc.Editor.WriteMessage(vbLf & "Info: Layerfilters have been updated" & vbCrLf)
 
             End If
-        Catch : F1_ReportFailures.Add("Error: Something went wrong updating Layer Filters (Step 13)")
+        Catch : ReportFailures.Add("Error: Something went wrong updating Layer Filters (Step 13)")
         End Try
         ProgressUp(pm, 10000)
         Dim PurgeList As New List(Of String)
@@ -392,16 +391,16 @@ Partial Public Class FrontEndGUI
         Dim PurgeFailures As New List(Of String)
         Try
             'files that have UKIE layers
-            RouteBList = FindUnmolestedLayerNames(CurrentDoc, AllRenamedLayers, Not DoUpdates)
+            UnmolestedLayerNames = FindUnmolestedLayerNames(CurrentDoc, AllRenamedLayers, Not DoUpdates)
             'strictly filter out non-Uniclass compliant layers (also includes our opinion of 'valid' prefixes)
             If Me.CheckBoxPurgeNonUniclass.Checked Then
-                For Each item In RouteBList
+                For Each item In UnmolestedLayerNames
                     Dim purge As Boolean = False
-                    Dim Add As String = PrirorexUniclassConnect.GetUniclassNotification(item, False)
+                    Dim Notation As String = PrirorexUniclassConnect.GetUniclassNotification(item, False)
                     ' A layer is marked for purge if it fails the standard check or has no
                     ' Uniclass notification. Layers still in use go to UnableToPurgeList instead
                     ' of being purged.
-                    If PrirorexUniclassConnect.IsStandard(UseGG184, item, True, Not UseLiveTables, False).Key = False Or IsNothing(Add) = True Then purge = True
+                    If PrirorexUniclassConnect.IsStandard(UseGG184, item, True, Not UseLiveTables, False).Key = False Or IsNothing(Notation) = True Then purge = True
                     If purge = True Then
                         If CanIPurge(CurrentDoc, db, item) = True Then
                             PurgeList.Add(item)
@@ -429,7 +428,7 @@ Partial Public Class FrontEndGUI
 
                 End If
             End If
-        Catch : F1_ReportFailures.Add("Error: Something went wrong purging (Step 14)")
+        Catch : ReportFailures.Add("Error: Something went wrong purging (Step 14)")
         End Try
         ProgressUp(pm, 10000)
         'count the number of layers after procesing
@@ -445,13 +444,13 @@ Partial Public Class FrontEndGUI
                     DirectCast(trans.GetObject(layerId, OpenMode.ForRead),
                              LayerTableRecord)
                     Dim LName As String = layerTblRec.Name
-                    Dim Add As String = PrirorexUniclassConnect.GetUniclassNotification(LName, False)
+                    Dim Notation As String = PrirorexUniclassConnect.GetUniclassNotification(LName, False)
                     Dim check As KeyValuePair(Of Boolean, String) = PrirorexUniclassConnect.IsStandard(UseGG184, LName, True, Not UseLiveTables, True)
                     ' This count is stricter than the one in step 1. A layer with no Uniclass
                     ' notification is also non-compliant here, and the count runs even when
                     ' CheckBoxEnsureCompliance is off, so before and after totals do not compare
                     ' like for like.
-                    If check.Key = False Or IsNothing(Add) = True Then
+                    If check.Key = False Or IsNothing(Notation) = True Then
                         CountNonCompliantAfter = CountNonCompliantAfter + 1
 
                     Else
@@ -466,11 +465,11 @@ Partial Public Class FrontEndGUI
         ' This is the expected final layer total: layers handled plus layers left alone, less
         ' those purged. For example 120 + 30 - 5 = 145. It is printed next to CountLayersAfter as
         ' a cross-check. PurgedSuccessfully is only filled when DoUpdates is True.
-        Dim ProcessedlayerCount As Integer = AllRenamedLayers.Count + RouteBList.Count - PurgedSuccessfully.Count
+        Dim ProcessedlayerCount As Integer = AllRenamedLayers.Count + UnmolestedLayerNames.Count - PurgedSuccessfully.Count
         CurrentDoc.Editor.WriteMessage(vbLf & "Info: " & AllRenamedLayers.Count & " total layers" & UpdateMessage & "processed, including new ones")
         ' Subtraction binds tighter than &, so the difference of the two counts is printed rather
         ' than two concatenated numbers.
-        CurrentDoc.Editor.WriteMessage(vbLf & "Info: " & RouteBList.Count - PurgedSuccessfully.Count & " layers" & UpdateMessage & "left alone and not processed" & vbCrLf)
+        CurrentDoc.Editor.WriteMessage(vbLf & "Info: " & UnmolestedLayerNames.Count - PurgedSuccessfully.Count & " layers" & UpdateMessage & "left alone and not processed" & vbCrLf)
         CurrentDoc.Editor.WriteMessage(vbLf & "Info: Total layers at completion " & ProcessedlayerCount.ToString & "(" & CountLayersAfter & " check)" & vbCrLf)
         CurrentDoc.Editor.WriteMessage(vbLf & "Info: Total layers " & StandardUsed & " compliant at completion " & CountCompliantAfter.ToString & " (" & If(UseLiveTables = True, "full check", "format check only") & ")" & vbCrLf)
         CurrentDoc.Editor.WriteMessage(vbLf & "Info: Total layers noncompliant with " & StandardUsed & " at completion " & CountNonCompliantAfter.ToString & vbCrLf)
@@ -478,25 +477,25 @@ Partial Public Class FrontEndGUI
         If CreateHTMLReport = True Then
             Try
                 'uses a html temp file and converts (where possible) to pdf
-                Dim TimeStamp As String = ReportConverter.GetRandomTempHtmlPath()
-                PrirorexReports.CreateFullTransformationReport(AllRenamedLayers, RouteBList, PurgedSuccessfully, ObjectDefaults, CountCompliantAfter, CountNonCompliantAfter, CurrentDoc, DoUpdates, TextBoxTemplate.Text, StandardUsed, TimeStamp)
+                Dim tempHtmlPath As String = ReportConverter.GetRandomTempHtmlPath()
+                PrirorexReports.CreateFullTransformationReport(AllRenamedLayers, UnmolestedLayerNames, PurgedSuccessfully, ObjectDefaults, CountCompliantAfter, CountNonCompliantAfter, CurrentDoc, DoUpdates, TextBoxTemplate.Text, StandardUsed, tempHtmlPath)
                 ' HTML is kept unless one of the other format buttons is checked.
                 Dim filetype As ReportConverter.FileType = ReportConverter.FileType.Html
                 If Me.RadioButtonExcel.Checked = True Then filetype = ReportConverter.FileType.Excel
                 If Me.RadioButtonWord.Checked = True Then filetype = ReportConverter.FileType.Doc
                 If Me.RadioButtonPDF.Checked = True Then filetype = ReportConverter.FileType.Pdf
                 If Me.RadioButtonTEXT.Checked = True Then filetype = ReportConverter.FileType.Text
-                ReportConverter.GenerateReportFileFromHTML(TimeStamp, Me.TextBoxReportName.Text, filetype)
+                ReportConverter.GenerateReportFileFromHTML(tempHtmlPath, Me.TextBoxReportName.Text, filetype)
                 ReportUtilities.OpenFileByDefaultBrowser(Me.TextBoxReportName.Text)
             Catch
-                F1_ReportFailures.Add("ERROR: Something went wrong creating the report (Final Step)")
+                ReportFailures.Add("ERROR: Something went wrong creating the report (Final Step)")
             End Try
         End If
         ' Failures are printed after the report has been written, so a report failure from the
         ' step above is included here.
-        If F1_ReportFailures.Count > 0 Then
+        If ReportFailures.Count > 0 Then
             CurrentDoc.Editor.WriteMessage(vbLf & "-v-v-v-v--IMPORTANT ERRORS--v-v-v-v-")
-            For Each Item In F1_ReportFailures
+            For Each Item In ReportFailures
                 CurrentDoc.Editor.WriteMessage(vbLf & " " & Item)
             Next
             CurrentDoc.Editor.WriteMessage(vbLf & "-^-^-^-^--IMPORTANT ERRORS--^-^-^-^-")
