@@ -278,7 +278,7 @@ Partial Public Class FrontEndGUI
         ' changed, " will be " when only reporting.
         If Me.CheckBoxUpdateDrawing.Checked Then ProcessOps(True, Me.CheckBoxGenerateReport.Checked, " were ") Else ProcessOps(False, Me.CheckBoxGenerateReport.Checked, " will be ")
         ' With a report requested, no completion box is shown here.
-        If Me.CheckBoxGenerateReport.Checked = False Then MsgBox("Layer Update Complete", 64, "UKIE Country Kit")
+        If Me.CheckBoxGenerateReport.Checked = False Then MsgBox("Layer Update Complete", MsgBoxStyle.Information, "UKIE Country Kit")
 
     End Sub
 
@@ -392,7 +392,7 @@ Partial Public Class FrontEndGUI
     End Function
 
     Private Sub ButtonHelp_Click(sender As Object, e As EventArgs)
-        MsgBox("This is Version 2.0.0a", 64, "Help")
+        MsgBox("This is Version 2.0.0a", MsgBoxStyle.Information, "Help")
     End Sub
 
     Private Sub Button7_Click(sender As Object, e As EventArgs) Handles Button7.Click

@@ -89,17 +89,15 @@ Partial Public Class FrontEndGUI
         Dim db As Database = doc.Database
         Dim ed As Editor = doc.Editor
 
-        Dim acCurDb As CivilDocument = CivilApplication.ActiveDocument
-        Dim lst As New List(Of xObjectDefault)
+        Dim civilDoc As CivilDocument = CivilApplication.ActiveDocument
 
         Using trcd As Transaction = db.TransactionManager.StartTransaction()
             ' Walks every value of the enum, so each object type gets one line.
             Dim stvals As System.Array = System.Enum.GetValues(GetType(Autodesk.Civil.Settings.SettingsObjectLayerType))
             Dim layername As String = ""
             For Each Item As SettingsObjectLayerType In stvals
-                layername = acCurDb.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(Item).LayerName.ToString
+                layername = civilDoc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(Item).LayerName.ToString
                 ed.WriteMessage(vbLf & "Info: '" & Item.ToString() & "' object default = '" & layername & "'")
-                Dim val = Item.ToString()
 
             Next
 
@@ -114,7 +112,6 @@ Partial Public Class FrontEndGUI
         Dim destDb As Database = acDoc.Database
         Dim ed As Editor = acDoc.Editor
 
-        Dim sourceDoc As CivilDocument = CivilDocument.GetCivilDocument(destDb)
         Dim destDoc As CivilDocument = CivilDocument.GetCivilDocument(destDb)
 
         Using acTrans As Transaction = destDb.TransactionManager.StartTransaction()

@@ -11,20 +11,20 @@ Public Class UniclassChecker
         TextBoxReportName.Text = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\LayerReport.html"
         TextBoxReportName.Tag = "LayerReport"
         Dim Adoc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
-        Dim UniclassChecklocal As Integer = 0
-        Dim UniclassCheckNBS As Integer = 0
+        Dim UniclassCount As Integer = 0
+        Dim GG184Count As Integer = 0
         Dim dbcurrent As Database = Adoc.Database
             'get quick score for current dwg
-            UniclassChecklocal = PrirorexModule.QuickStandardCheck(dbcurrent, False)
-            UniclassCheckNBS = PrirorexModule.QuickStandardCheck(dbcurrent, True)
+            UniclassCount = PrirorexModule.QuickStandardCheck(dbcurrent, False)
+            GG184Count = PrirorexModule.QuickStandardCheck(dbcurrent, True)
         ' Both quick scores below 10 give no recommendation and fall back to Uniclass. A tie at 10
         ' or more also goes to Uniclass, since the check below uses >=.
-        If UniclassChecklocal < 10 And UniclassCheckNBS < 10 Then
+        If UniclassCount < 10 And GG184Count < 10 Then
             'no clue, set NBS as default
             GroupBoxChooseStandard.Text = "Standard"
             RadioButtonUniclass.Checked = True
         Else
-            If UniclassChecklocal >= UniclassCheckNBS Then
+            If UniclassCount >= GG184Count Then
                 GroupBoxChooseStandard.Text = "Standard (recommended Uniclass)"
                 RadioButtonUniclass.Checked = True
             Else
@@ -145,7 +145,6 @@ Public Class UniclassChecker
                 Exit Sub
             End If
 
-            Dim AcEd As Editor = Adoc.Editor
 
             Dim CompliantLayers As New List(Of LayerCompliance)
             Dim NonCompliantLayers As New List(Of LayerCompliance)
@@ -159,7 +158,7 @@ Public Class UniclassChecker
 
 
                             'GG184 warning first
-                            Dim GG184notification As String = PrirorexUniclassConnect.GetUniclassNotification(LayerTableRecordName, False)
+                            Dim Notation As String = PrirorexUniclassConnect.GetUniclassNotification(LayerTableRecordName, False)
                             Dim NameResult As KeyValuePair(Of Boolean, String) = PrirorexUniclassConnect.IsStandard(useGG184, LayerTableRecordName, CheckBoxRespectCase.Checked, CheckBoxFormatOnly.Checked, True)
                             Dim layerFails As New List(Of KeyValuePair(Of String, String))
 
@@ -177,20 +176,20 @@ Public Class UniclassChecker
 
                             End If
 
-                            ' Table checks run only when a notification was found and Format Only
+                            ' Table checks run only when a notation was found and Format Only
                             ' is off.
-                            If GG184notification IsNot Nothing And CheckBoxFormatOnly.Checked = False Then
-                                Dim ErrorResult As List(Of KeyValuePair(Of String, String)) = PrirorexUniclassConnect.CheckNotificationByTable(GG184notification, useGG184, True)
+                            If Notation IsNot Nothing And CheckBoxFormatOnly.Checked = False Then
+                                Dim ErrorResult As List(Of KeyValuePair(Of String, String)) = PrirorexUniclassConnect.CheckNotificationByTable(Notation, useGG184, True)
                                 layerFails.AddRange(ErrorResult)
                             End If
 
                             ' Every layer goes into AllLayers and into exactly one of the
                             ' compliant or non-compliant lists.
-                            Dim isComplaint As Boolean = PrirorexUniclassConnect.IsCompliant(layerFails)
-                            Dim layerComplied As New LayerCompliance(LayerTableRecordName, isComplaint, layerFails)
+                            Dim isCompliant As Boolean = PrirorexUniclassConnect.IsCompliant(layerFails)
+                            Dim layerComplied As New LayerCompliance(LayerTableRecordName, isCompliant, layerFails)
                             AllLayers.Add(layerComplied)
 
-                            If isComplaint = True Then
+                            If isCompliant = True Then
                                 CompliantLayers.Add(layerComplied)
                             Else
                                 NonCompliantLayers.Add(layerComplied)
