@@ -71,12 +71,9 @@ Module PrirorexUniclassConnect
     ''' </summary>
     Public Function CheckRole(ByVal Role As String) As String
 
-        Dim TranslatedRole As String
-
         For Each Pair As KeyValuePair(Of String, String) In UniclassIndexes
             If String.Equals(Pair.Value, Role) Then
-                TranslatedRole = Pair.Key
-                Return TranslatedRole
+                Return Pair.Key
             End If
         Next
 
@@ -232,14 +229,10 @@ Module PrirorexUniclassConnect
             End If
         End If
 
-        Dim prime As Integer = 2
-
-        Dim Root As String
-
-        Root = Left(Notation, prime)
+        Dim RoleLevel As Integer = 2
 
         Dim ReturnList As New List(Of KeyValuePair(Of String, String))
-        ReturnList.AddRange(GetRecursiveNotification(UniclassTables, Notation, prime, ConsiderCase))
+        ReturnList.AddRange(GetRecursiveNotification(UniclassTables, Notation, RoleLevel, ConsiderCase))
         Return ReturnList
     End Function
 
@@ -416,11 +409,11 @@ Module PrirorexUniclassConnect
         Dim content As String
 
         Try
-            Dim classifier As Integer = InStr(3, ProspectLayerName, "-")
+            Dim DashPosition As Integer = InStr(3, ProspectLayerName, "-")
 
             role = Mid(ProspectLayerName, 3, 2)
 
-            content = Mid(ProspectLayerName, 3, classifier - 3)
+            content = Mid(ProspectLayerName, 3, DashPosition - 3)
 
             Dim dodgy As Boolean = False
 
@@ -845,17 +838,17 @@ Module PrirorexUniclassConnect
                 Return Compliance
             End If
 
-            Dim Fragmentor As Integer = 6
+            Dim SegmentStart As Integer = 6
             'Now check content is classification with presentation codes
             Dim Terminator As Boolean = False
 
             ' Walks the notation in three-character steps from position 6. Each group must be two
             ' digits and an underscore, or two digits and the "-" that closes the notation. For
-            ' "A-Ss_25_10-M_Walls" the segments are "25_" then "10-", leaving Fragmentor at 12,
+            ' "A-Ss_25_10-M_Walls" the segments are "25_" then "10-", leaving SegmentStart at 12,
             ' the first presentation character. A segment cut short by the end of the name ends in
             ' neither "-" nor "_" and fails, so the loop cannot run past the name.
             Do Until Terminator
-                Dim Segment As String = Mid(LayerName, Fragmentor, 3)
+                Dim Segment As String = Mid(LayerName, SegmentStart, 3)
 
                 If Right(Segment, 1) = "-" Then
                     Terminator = True
@@ -870,38 +863,38 @@ Module PrirorexUniclassConnect
                         Compliance = New KeyValuePair(Of Boolean, String)(False, "ChildRefNotTerminatedCorrectly'" & Right(Segment, 1) & "'")
                         Return Compliance
                     End If
-                Fragmentor += 3
+                SegmentStart += 3
             Loop
 
             ' This is the offset of the next underscore from the presentation start, which equals
             ' the presentation length: "M_Walls" gives 1 and "M2_Walls" gives 2. With no
             ' underscore InStr returns 0, the offset goes negative and fails the 1-or-2 test.
-            Dim LowBar As Integer = InStr(Fragmentor, LayerName, "_") - Fragmentor
+            Dim LowBar As Integer = InStr(SegmentStart, LayerName, "_") - SegmentStart
 
             If Not LowBar = 1 And Not LowBar = 2 Then
                 Compliance = New KeyValuePair(Of Boolean, String)(False, "PresentationCodeMaybeIncorrect")
                 Return Compliance
             End If
 
-            If Not IsCharAlpha(Mid(LayerName, Fragmentor, 1), ConsiderCase, True) Then
+            If Not IsCharAlpha(Mid(LayerName, SegmentStart, 1), ConsiderCase, True) Then
 
                 Compliance = New KeyValuePair(Of Boolean, String)(False, "PresentationCodeMaybeIncorrect")
                 Return Compliance
             End If
 
-            If LowBar = 2 And Not IsCharAlphaNumeric(Mid(LayerName, Fragmentor + 1, 1), ConsiderCase, True) Then
+            If LowBar = 2 And Not IsCharAlphaNumeric(Mid(LayerName, SegmentStart + 1, 1), ConsiderCase, True) Then
 
                 Compliance = New KeyValuePair(Of Boolean, String)(False, "PresentationCodeMaybeIncorrect")
                 Return Compliance
             End If
 
-            If Not Mid(LayerName, Fragmentor + LowBar, 1) = "_" Then
+            If Not Mid(LayerName, SegmentStart + LowBar, 1) = "_" Then
                 Compliance = New KeyValuePair(Of Boolean, String)(False, "UnderscoreDoesNotTerminatePresentationCode")
                 Return Compliance
             End If
 
             'Finally Check that there is a leading capital on first letter of description
-            Dim Description2 As String = Mid(LayerName, Fragmentor + LowBar + 1)
+            Dim Description2 As String = Mid(LayerName, SegmentStart + LowBar + 1)
 
             If Not IsCharAlphaNumeric(Left(Description2, 1), ConsiderCase, True) Then
                 Compliance = New KeyValuePair(Of Boolean, String)(False, "DescriptionShouldStartWithCapital")
@@ -966,11 +959,11 @@ Module PrirorexUniclassConnect
 
         Dim Result As String = "IndexNotFound"
 
-        For Each Latch As KeyValuePair(Of String, String) In UniclassIndexes
-            If String.Equals(UCase(Latch.Value), UCase(Index)) Then
+        For Each Pair As KeyValuePair(Of String, String) In UniclassIndexes
+            If String.Equals(UCase(Pair.Value), UCase(Index)) Then
 
                 If ConsiderCase Then 'Exact match case needed
-                    If String.Equals(Latch.Value, Index) Then
+                    If String.Equals(Pair.Value, Index) Then
 
                     Else
                         Result = "IndexHasWrongTxtCase'" & Index & "'"
@@ -1039,11 +1032,11 @@ Module PrirorexUniclassConnect
 
         Dim Returnlist As New List(Of ClassificationNode)
         For Each Item In Roles
-            Dim Tester As ClassificationNode = Await CreateTable(Item.Value, LiveCheck, supresserrormessages)
-            If Not IsNothing(Tester) Then
+            Dim Table As ClassificationNode = Await CreateTable(Item.Value, LiveCheck, supresserrormessages)
+            If Not IsNothing(Table) Then
 
 
-                Returnlist.Add(Tester)
+                Returnlist.Add(Table)
 
             End If
 
@@ -1099,8 +1092,8 @@ Module PrirorexUniclassConnect
             ' The Finally runs after the Catch has cleared the list. So a failed layer read, or a
             ' drawing with no recognised role code, falls back to every role.
             If Roles.Count = 0 Then
-                Dim Roleddd As List(Of KeyValuePair(Of String, String)) = CreateIndexes()
-                For Each Item In Roleddd
+                Dim Indexes As List(Of KeyValuePair(Of String, String)) = CreateIndexes()
+                For Each Item In Indexes
                     Roles.Add(Item.Value)
                 Next
             End If
@@ -1142,11 +1135,11 @@ Module PrirorexUniclassConnect
         Try
             ' Any earlier table for this role is removed first. Exit For runs straight after
             ' Remove because advancing a List enumerator after the list has changed throws.
-            For Each boink In UniclassTables
+            For Each ExistingTable In UniclassTables
 
-                If String.Equals(boink.Notation, Role) Then
+                If String.Equals(ExistingTable.Notation, Role) Then
 
-                    UniclassTables.Remove(boink)
+                    UniclassTables.Remove(ExistingTable)
 
                     Exit For
 
@@ -1171,13 +1164,12 @@ Module PrirorexUniclassConnect
         If LiveCheck Then
 
 
-            Dim client As HttpResponseMessage = Await CallApiAsync("Definitions/uniclass2015/" & Role & "/" & ClassificationLevel)
+            Dim response As HttpResponseMessage = Await CallApiAsync("Definitions/uniclass2015/" & Role & "/" & ClassificationLevel)
             Dim data As String = Nothing
 
-            If client IsNot Nothing AndAlso client.IsSuccessStatusCode Then
-                data = Nothing
+            If response IsNot Nothing AndAlso response.IsSuccessStatusCode Then
                 Try
-                    data = Await client.Content.ReadAsStringAsync()
+                    data = Await response.Content.ReadAsStringAsync()
                 Catch
                 End Try
 
@@ -1277,15 +1269,15 @@ PostTotal:
 
 
     Public Async Function CheckNotification(Notification As String) As Task(Of KeyValuePair(Of Boolean, String))
-        Dim client As HttpResponseMessage = Await CallApiAsync("Definitions/uniclass2015/" & Notification & "/1")
-        If client Is Nothing Then Return New KeyValuePair(Of Boolean, String)(False, Nothing)
-        If client.IsSuccessStatusCode Then
-            Dim data As String = CStr(Await client.Content.ReadAsStringAsync())
+        Dim response As HttpResponseMessage = Await CallApiAsync("Definitions/uniclass2015/" & Notification & "/1")
+        If response Is Nothing Then Return New KeyValuePair(Of Boolean, String)(False, Nothing)
+        If response.IsSuccessStatusCode Then
+            Dim data As String = Await response.Content.ReadAsStringAsync()
             Return New KeyValuePair(Of Boolean, String)(True, data)
         Else
 
             ' On failure the value holds the numeric HTTP status as text, e.g. "404".
-            Return New KeyValuePair(Of Boolean, String)(False, CStr(CInt(client.StatusCode)))
+            Return New KeyValuePair(Of Boolean, String)(False, CStr(CInt(response.StatusCode)))
         End If
 
 
@@ -1323,22 +1315,22 @@ PostTotal:
                 If Not IsNothing(Notation) And LayerIsUniclass(CADlayername).Key Then
                     Dim ApiQuery As KeyValuePair(Of Boolean, String) = Await CheckNotification(Notation)
                     If ApiQuery.Key Then
-                        Dim client As HttpResponseMessage = Await CallApiAsync("Definitions/uniclass2015/" & Notation & "/1", UniclassHTTPClient)
-                        If client IsNot Nothing AndAlso client.IsSuccessStatusCode Then
-                            Dim data As String = CStr(Await client.Content.ReadAsStringAsync())
+                        Dim response As HttpResponseMessage = Await CallApiAsync("Definitions/uniclass2015/" & Notation & "/1", UniclassHTTPClient)
+                        If response IsNot Nothing AndAlso response.IsSuccessStatusCode Then
+                            Dim data As String = Await response.Content.ReadAsStringAsync()
                             Dim CurrentNode As ClassificationNode = JsonConvert.DeserializeObject(Of ClassificationNode)(data)
 
                             ' The tree lists the node itself first, then its ancestors in the
                             ' order the service returns them.
                             PossibleTree.Add(New KeyValuePair(Of String, String)(CurrentNode.Notation, CurrentNode.Title))
-                            Dim clientAnc As HttpResponseMessage = Await CallApiAsync("Definitions/uniclass2015/ancestors/" & Notation, UniclassHTTPClient)
+                            Dim responseAnc As HttpResponseMessage = Await CallApiAsync("Definitions/uniclass2015/ancestors/" & Notation, UniclassHTTPClient)
 
                             ' Without an answer from the ancestors request the tree holds the node alone.
-                            If clientAnc IsNot Nothing AndAlso clientAnc.IsSuccessStatusCode Then
-                            Dim dataAnc As String = CStr(Await clientAnc.Content.ReadAsStringAsync())
-                            Dim LClass As List(Of ClassificationNode) = JsonConvert.DeserializeObject(Of List(Of ClassificationNode))(dataAnc)
+                            If responseAnc IsNot Nothing AndAlso responseAnc.IsSuccessStatusCode Then
+                            Dim dataAnc As String = Await responseAnc.Content.ReadAsStringAsync()
+                            Dim Ancestors As List(Of ClassificationNode) = JsonConvert.DeserializeObject(Of List(Of ClassificationNode))(dataAnc)
 
-                            For Each ancestor As ClassificationNode In LClass
+                            For Each ancestor As ClassificationNode In Ancestors
                                 PossibleTree.Add(New KeyValuePair(Of String, String)(ancestor.Notation, ancestor.Title))
                             Next
                             End If
