@@ -153,15 +153,15 @@ Module PrirorexModule
             Dim Lines() As String = LayerMappingTable.Split({Environment.NewLine}, StringSplitOptions.None)
             Dim hashed As Boolean = (Not FindCol(Lines(0), 0, True) = "ANDLE") ' this bit is a fudge in case the array does not have a header
             Dim width As String() = Lines(0).Split(",".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-            Dim Incept(Lines.Length, width.Length) As String
+            Dim MappingArray(Lines.Length, width.Length) As String
             ' Convert comma delimited string to array
             For i As Integer = 0 To UBound(Lines)
                 For j As Integer = 0 To UBound(width)
-                    Incept(i, j) = FindCol(Lines(i), j, hashed)
+                    MappingArray(i, j) = FindCol(Lines(i), j, hashed)
                 Next
             Next
-            If Not Incept(0, 0) = "HANDLE" Then Return Nothing 'Error avoidance, can only compare using handles
-            Return Incept
+            If Not MappingArray(0, 0) = "HANDLE" Then Return Nothing 'Error avoidance, can only compare using handles
+            Return MappingArray
         Catch ex As System.Exception
             Return Nothing
         End Try
@@ -196,12 +196,12 @@ Module PrirorexModule
         Dim EdgePart As String = Strings.Left(ProcessName, idx).TrimStart("-").TrimEnd("_")
         Dim newName As String = Nothing
 
-        Dim mbits() As String = NotationPart.Split({"_"}, StringSplitOptions.None)
-        Dim numbits As Integer = mbits.Length
+        Dim NotationGroups() As String = NotationPart.Split({"_"}, StringSplitOptions.None)
+        Dim GroupCount As Integer = NotationGroups.Length
         Dim lyrNotation As String = ""
-        If numbits < 2 Or numbits > 5 Then Return New KeyValuePair(Of Boolean, String)(False, "Conversion Failure: Notation Too Long(" & numbits & ")")
-        For i As Integer = 0 To UBound(mbits)
-            lyrNotation += mbits(i)
+        If GroupCount < 2 Or GroupCount > 5 Then Return New KeyValuePair(Of Boolean, String)(False, "Conversion Failure: Notation Too Long(" & GroupCount & ")")
+        For i As Integer = 0 To UBound(NotationGroups)
+            lyrNotation += NotationGroups(i)
             If i = 2 Then Exit For
         Next
 
@@ -215,7 +215,7 @@ Module PrirorexModule
     Function MigrateAllLayersToGG184()
         Dim makeChanges As Boolean = False
         Dim c3doc As CivilDocument
-        Dim o_arrs As Array
+        Dim ObjectLayerTypes As Array
         Dim acadDoc As Document = Core.Application.DocumentManager.MdiActiveDocument
         Dim acadDB As Database
         acadDB = acadDoc.Database
@@ -263,8 +263,8 @@ Module PrirorexModule
             makeChanges = False
             ed.WriteMessage(vbLf + "Updating Object Defaults" & vbCrLf)
             c3doc = CivilDocument.GetCivilDocument(acadDB)
-            o_arrs = System.Enum.GetValues(GetType(SettingsObjectLayerType))
-            For Each enumVal As SettingsObjectLayerType In o_arrs
+            ObjectLayerTypes = System.Enum.GetValues(GetType(SettingsObjectLayerType))
+            For Each enumVal As SettingsObjectLayerType In ObjectLayerTypes
                 Dim sobj = c3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(enumVal).ObjectType.ToString
                 Dim curlayer = c3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(enumVal).LayerName.ToString
                 Dim newKVP As KeyValuePair(Of Boolean, String) = Convert2GG184(curlayer, True, False)
@@ -288,23 +288,21 @@ Module PrirorexModule
 
     End Function
     Function CalculateSYSATIXYears(pDb As Database) As Integer()
-        Dim UKIEresults() As String = My.Resources.SYSATIX_Layer_Handles.Split({Environment.NewLine}, StringSplitOptions.None)
-        Dim fields() As String = UKIEresults(0).Split(",".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+        Dim TableLines() As String = My.Resources.SYSATIX_Layer_Handles.Split({Environment.NewLine}, StringSplitOptions.None)
+        Dim fields() As String = TableLines(0).Split(",".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
         Dim count(fields.Length) As Integer
         Dim total As Integer = 0
-
-        Dim acadDoc As Document = Core.Application.DocumentManager.MdiActiveDocument
 
         Using pTx As Transaction = pDb.TransactionManager.StartTransaction
             Dim lt As LayerTable = pTx.GetObject(pDb.LayerTableId, OpenMode.ForRead)
             For Each oid As ObjectId In lt
                 Dim ltr As LayerTableRecord = pTx.GetObject(oid, OpenMode.ForRead)
                 total += 1
-                For post As Integer = 1 To UKIEresults.Length - 1
-                    For thing As Integer = 1 To fields.Length - 1
-                        If Not ltr.Handle.Value.ToString = FindCol(UKIEresults(post), 0, False) Then Continue For
-                        If Not ltr.Name = FindCol(UKIEresults(post), thing, True) Then Continue For
-                        count(thing) += 1
+                For row As Integer = 1 To TableLines.Length - 1
+                    For col As Integer = 1 To fields.Length - 1
+                        If Not ltr.Handle.Value.ToString = FindCol(TableLines(row), 0, False) Then Continue For
+                        If Not ltr.Name = FindCol(TableLines(row), col, True) Then Continue For
+                        count(col) += 1
                     Next
                 Next
             Next
@@ -322,13 +320,13 @@ Module PrirorexModule
     End Function
 
     Public Function CopyLegacy(PassLine As String, LastColNumber As Integer) As String
-        Dim aString() As String = Split(PassLine, ",")
+        Dim Columns() As String = Split(PassLine, ",")
         Dim sToCopy As String = Nothing
-        For Each alpha As String In aString
-            If Strings.Left(alpha, 11) = "####LEGACY:" Then sToCopy = alpha
+        For Each Column As String In Columns
+            If Strings.Left(Column, 11) = "####LEGACY:" Then sToCopy = Column
         Next
-        If Not IsNothing(sToCopy) AndAlso aString(LastColNumber) = "" Then aString(LastColNumber) = sToCopy
-        CopyLegacy = Join(aString, ",")
+        If Not IsNothing(sToCopy) AndAlso Columns(LastColNumber) = "" Then Columns(LastColNumber) = sToCopy
+        CopyLegacy = Join(Columns, ",")
     End Function
     Function ReplaceCol(PassLine As String, ColNum As Integer, ReplacementValue As String) As String
         Dim cArray As String = PassLine + ","
@@ -439,11 +437,11 @@ Module PrirorexModule
                 For Each oid As ObjectId In lt
                     Dim ltr As LayerTableRecord = pTx.GetObject(oid, OpenMode.ForRead)
 
-                    Dim test As String = ltr.Name
-                    If (test = "C-Zz8085ee-Outline") Then test = "C-Zz8085-M-2DTree_Outline"
-                    If (test = "C-Zz8085ee-Hatch") Then test = "C-Zz8085-M-2DTree_Hatch"
+                    Dim LayerName As String = ltr.Name
+                    If (LayerName = "C-Zz8085ee-Outline") Then LayerName = "C-Zz8085-M-2DTree_Outline"
+                    If (LayerName = "C-Zz8085ee-Hatch") Then LayerName = "C-Zz8085-M-2DTree_Hatch"
                     Dim ltyr As LinetypeTableRecord = pTx.GetObject(ltr.LinetypeObjectId, OpenMode.ForRead)
-                    layerList.Add(New TransposedLayer(ltr.Handle, test, ltyr.Name, ltr.Color,
+                    layerList.Add(New TransposedLayer(ltr.Handle, LayerName, ltyr.Name, ltr.Color,
                                                        ltr.LineWeight,
                                                        ltr.Transparency,
                                                        ltr.IsPlottable,
@@ -507,18 +505,16 @@ Module PrirorexModule
 
             Using TransactionRemote As Transaction = RemoteDB.TransactionManager.StartTransaction
                 Using TransactionLocal As Transaction = LocalDB.TransactionManager.StartTransaction
-                    Dim o_arrs As Array
+                    Dim ObjectLayerTypes As Array
                     Dim localLayername As String
                     Dim RemoteLayerName As String
                     Dim robjectDefault As String
-                    o_arrs = System.Enum.GetValues(GetType(SettingsObjectLayerType))
+                    ObjectLayerTypes = System.Enum.GetValues(GetType(SettingsObjectLayerType))
 
                     localLayername = ""
                     RemoteLayerName = ""
                     robjectDefault = ""
-                    For Each enumVal As SettingsObjectLayerType In o_arrs
-                        Dim t As SettingsObjectLayerType = enumVal
-                        Dim tname As String = t.ToString
+                    For Each t As SettingsObjectLayerType In ObjectLayerTypes
                         Try
                             localLayername = xLocalC3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(t).LayerName.ToString
                             RemoteLayerName = xRemoteC3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(t).LayerName.ToString
@@ -536,7 +532,7 @@ Module PrirorexModule
                             robjectDefault = xRemoteC3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(t).ObjectType.ToString
 
                         Catch
-                            'Resolve known Missing Object Default Types for older code. In this case tname is the object default type.
+                            'Resolve known Missing Object Default Types for older code. In this case the enum name is the object default type.
                             robjectDefault = t.ToString
                             If robjectDefault = "Intersection" Then
                                 PassED.WriteMessage(vbLf &
@@ -575,7 +571,6 @@ Module PrirorexModule
         Return False
     End Function
     Function DoesLayerExist(PassedCADDb As Database, LayerName As String, AlreadyDone As List(Of KeyValuePair(Of String, String)), Optional CaseSensitive As Boolean = False) As Boolean
-        Dim outleftover As Boolean = False
         If Not IsNothing(AlreadyDone) Then
             For Each kvp As KeyValuePair(Of String, String) In AlreadyDone
                 If kvp.Value = LayerName Then Return True
@@ -597,7 +592,7 @@ Module PrirorexModule
                 End If
             End Using
         End Using
-        Return outleftover
+        Return False
     End Function
 
     Sub DeleteFilterTree(ByRef LocalTree As LayerFilterTree, ByRef LocalLF As LayerFilter, ByRef RemoteFilterCollection As LayerFilterCollection, ByRef dCounter As Integer)
@@ -709,9 +704,9 @@ Module PrirorexModule
 
     End Function
     Function ChangeLayersInCivil3DSettings(LocalDoc As Document, CivilDoc As CivilDocument)
-        Dim dfiles() As Type = Assembly.GetExecutingAssembly.GetTypes
-        For Each fDem As Type In dfiles
-            LocalDoc.Editor.WriteMessage("Info: Type " & fDem.Name & "' " & vbCrLf)
+        Dim AssemblyTypes() As Type = Assembly.GetExecutingAssembly.GetTypes
+        For Each AssemblyType As Type In AssemblyTypes
+            LocalDoc.Editor.WriteMessage("Info: Type " & AssemblyType.Name & "' " & vbCrLf)
         Next
 
         Return Nothing
@@ -869,10 +864,10 @@ Module PrirorexModule
             For col As Integer = 1 To UBound(LayerMappingTable, 2) - 1
                 If LayerMappingTable(row, col) = LayerName Then
                     Matched = True
-                    For CC As Integer = 1 To UBound(LayerMappingTable, 2)
-                        If Strings.Left(LayerMappingTable(row, CC), 11) = "####LEGACY:" Then
-                            Dim test As String = ForceStandardLayerName(GG184, Mid(LayerMappingTable(row, CC), 12) + "Legacy")
-                            Return New KeyValuePair(Of String, String)(LayerName, test)
+                    For LegacyCol As Integer = 1 To UBound(LayerMappingTable, 2)
+                        If Strings.Left(LayerMappingTable(row, LegacyCol), 11) = "####LEGACY:" Then
+                            Dim LegacyName As String = ForceStandardLayerName(GG184, Mid(LayerMappingTable(row, LegacyCol), 12) + "Legacy")
+                            Return New KeyValuePair(Of String, String)(LayerName, LegacyName)
                         End If
                     Next
                     Exit For ' Need to exit if comparison level has match to reduce number to legacy codes
@@ -1070,23 +1065,22 @@ Module PrirorexModule
             Dim c3doc As CivilDocument = CivilDocument.GetCivilDocument(LocalDb)
             Dim outList As New List(Of KeyValuePair(Of String, KeyValuePair(Of String, String)))
             Using pTx As Transaction = LocalDb.TransactionManager.StartTransaction
-                Dim o_arrs As Array = System.Enum.GetValues(GetType(SettingsObjectLayerType))
+                Dim ObjectLayerTypes As Array = System.Enum.GetValues(GetType(SettingsObjectLayerType))
                 Dim ToThisLayer As String = ""
-                Dim SubNoun As String = ""
-                For Each enumVal As SettingsObjectLayerType In o_arrs
-                    Dim t2 As SettingsObjectLayerType = enumVal
-                    SubNoun = c3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(t2).ObjectType.ToString
-                    If EntryName.ObjectDefaultName = SubNoun Then
+                Dim ObjectTypeName As String = ""
+                For Each t2 As SettingsObjectLayerType In ObjectLayerTypes
+                    ObjectTypeName = c3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(t2).ObjectType.ToString
+                    If EntryName.ObjectDefaultName = ObjectTypeName Then
                         ToThisLayer = EntryName.NewLayer
                         If DoesLayerExist(LocalDb, ToThisLayer, Nothing) Then
                             If Not c3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(t2).LayerName = ToThisLayer Then
                                 Try
                                     c3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(t2).LayerName = ToThisLayer
                                     Dim Layerchange As New KeyValuePair(Of String, String)(EntryName.OldLayer, ToThisLayer)
-                                    outList.Add(New KeyValuePair(Of String, KeyValuePair(Of String, String))(SubNoun, Layerchange))
+                                    outList.Add(New KeyValuePair(Of String, KeyValuePair(Of String, String))(ObjectTypeName, Layerchange))
                                     bChangeMade = True
                                 Catch
-                                    ListOfErrors.Add("Object Default was not changed! [" & SubNoun & "] [" & EntryName.OldLayer & "] >> [" & ToThisLayer & "] x")
+                                    ListOfErrors.Add("Object Default was not changed! [" & ObjectTypeName & "] [" & EntryName.OldLayer & "] >> [" & ToThisLayer & "] x")
                                     bChangeMade = False
                                 End Try
 
@@ -1104,8 +1098,8 @@ Module PrirorexModule
     Public Function UpdateObjectDefaults(acadDB As Database, c3doc As CivilDocument, AcadDoc As Document, ObjectList As List(Of KeyValuePair(Of String, String)), Optional DoUpdate As Boolean = True, Optional AlreadyDone As List(Of KeyValuePair(Of String, String)) = Nothing) As List(Of KeyValuePair(Of String, KeyValuePair(Of String, String)))
         Dim outList As New List(Of KeyValuePair(Of String, KeyValuePair(Of String, String)))
         Using pTx As Transaction = Core.Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction
-            Dim enumVal As Array = System.Enum.GetValues(GetType(SettingsObjectLayerType)) ' Get ENUM of all object layers
-            For Each t As SettingsObjectLayerType In enumVal ' for each OBJECTDEFAULT ENUM
+            Dim ObjectLayerTypes As Array = System.Enum.GetValues(GetType(SettingsObjectLayerType)) ' Get ENUM of all object layers
+            For Each t As SettingsObjectLayerType In ObjectLayerTypes ' for each OBJECTDEFAULT ENUM
                 Dim sName As SettingsObjectLayerType = c3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(t).ObjectType
                 Dim tname As String = sName.ToString
                 Dim curLay As String = c3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(t).LayerName.ToString
@@ -1114,8 +1108,8 @@ Module PrirorexModule
                         If DoesLayerExist(acadDB, skv.Value, AlreadyDone) Then
                             If Not c3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(t).LayerName = skv.Value Then
                                 If DoUpdate Then c3doc.Settings.DrawingSettings.ObjectLayerSettings.GetObjectLayerSetting(t).LayerName = skv.Value
-                                Dim liste As New KeyValuePair(Of String, String)(curLay, skv.Value)
-                                outList.Add(New KeyValuePair(Of String, KeyValuePair(Of String, String))(tname, liste))
+                                Dim LayerChange As New KeyValuePair(Of String, String)(curLay, skv.Value)
+                                outList.Add(New KeyValuePair(Of String, KeyValuePair(Of String, String))(tname, LayerChange))
                             End If
                         Else
                             If DoUpdate Then
