@@ -250,13 +250,13 @@ Public Class PrirorexReports
         oHtmlWriter.RenderTd("New Value", True)
         oHtmlWriter.RenderTd("Updated", True)
         oHtmlWriter.TrEnd()
-        For Each Thing In ObjectDefaultListings
+        For Each Item In ObjectDefaultListings
             oHtmlWriter.TrBegin()
-            oHtmlWriter.RenderTd(Thing.ObjectDefaultName)
-            oHtmlWriter.RenderTd(Thing.OldLayer)
-            oHtmlWriter.RenderTd(Thing.NewLayer)
+            oHtmlWriter.RenderTd(Item.ObjectDefaultName)
+            oHtmlWriter.RenderTd(Item.OldLayer)
+            oHtmlWriter.RenderTd(Item.NewLayer)
             ' The Boolean is converted to its text form, "True" or "False", for the cell.
-            oHtmlWriter.RenderTd(Thing.SuccessFullyCreated)
+            oHtmlWriter.RenderTd(Item.SuccessFullyCreated)
             oHtmlWriter.TrEnd()
         Next
 
@@ -437,25 +437,25 @@ Public Class PrirorexReports
             oHtmlWriter.TrEnd()
             ' No filtering on Compliant happens here. Every item in ReportList gets a row, so the
             ' caller decides which layers appear.
-            For Each Thing In ReportList
+            For Each Item In ReportList
                 oHtmlWriter.TrBegin()
-                oHtmlWriter.RenderTd(Thing.LayerName)
-                oHtmlWriter.RenderTd(Thing.Compliant.ToString, True, "center")
+                oHtmlWriter.RenderTd(Item.LayerName)
+                oHtmlWriter.RenderTd(Item.Compliant.ToString, True, "center")
                 Dim reasons As String = Nothing
-                Dim foundi As Boolean = False
-                For Each Classification In Thing.NotationList
+                Dim found As Boolean = False
+                For Each Classification In Item.NotationList
                     ' Every classification entry is listed, not just failures. Bracketed entries
                     ' are highlighted so the failing parts stand out.
                     If Left(Classification.Value, 1) = "[" And Right(Classification.Value, 1) = "]" Then
                         reasons += Classification.Key & ": " & "<font color = 'red'>" & Classification.Value & "</font>" & "<br>"
-                        foundi = True
+                        found = True
                     Else
                         reasons += Classification.Key & ": " & Classification.Value & "<br>"
                     End If
                 Next
                 ' If no entry is bracketed, the row gets an "[UnknownReason]" marker. This keeps a
                 ' listed layer from appearing with no visible failure.
-                If foundi = False Then
+                If found = False Then
                     reasons += "Error: " & "<font color = 'red'>" & "[" & "UnknownReason" & "]" & "</font>"
                 End If
                 oHtmlWriter.RenderTd(reasons)
@@ -476,24 +476,24 @@ Public Class PrirorexReports
             oHtmlWriter.RenderTd("Compliant", True, "center")
             oHtmlWriter.RenderTd("Reason", True)
             oHtmlWriter.TrEnd()
-            For Each Thing In ReportList
+            For Each Item In ReportList
                 oHtmlWriter.TrBegin()
-                oHtmlWriter.RenderTd(Thing.LayerName)
-                oHtmlWriter.RenderTd(Thing.Compliant.ToString, True, "center")
-                Dim foundi As Boolean = False
+                oHtmlWriter.RenderTd(Item.LayerName)
+                oHtmlWriter.RenderTd(Item.Compliant.ToString, True, "center")
+                Dim found As Boolean = False
                 Dim reasons As String = Nothing
-                For Each Classification In Thing.NotationList
+                For Each Classification In Item.NotationList
                     ' Only the first bracketed entry is reported. Exit For skips the rest, and the
                     ' value is not coloured in this basic form.
                     If Left(Classification.Value, 1) = "[" And Right(Classification.Value, 1) = "]" Then
-                        foundi = True
+                        found = True
                         reasons = Classification.Key & ": " & Classification.Value & "<br>"
                         Exit For
                     End If
                 Next
 
                 ' When nothing bracketed is found, the reason cell holds the marker.
-                If foundi = False Then
+                If found = False Then
                     reasons = "Error: " & "[" & "UnknownReason" & "]"
                 End If
                 oHtmlWriter.RenderTd(reasons)
@@ -537,14 +537,14 @@ Public Class PrirorexReports
             oHtmlWriter.RenderTd("Process", True)
             oHtmlWriter.RenderTd("Success", True, "center")
             oHtmlWriter.TrEnd()
-            For Each Thing In ReportList
-                Dim oldLayer As String = Thing.Key.Key
+            For Each Item In ReportList
+                Dim oldLayer As String = Item.Key.Key
                 ' An empty original name means the layer was imported. It is shown as "n/a" rather
                 ' than as a blank cell.
                 If oldLayer = "" Then oldLayer = "n/a"
-                Dim newLayer As String = Thing.Key.Value
-                Dim process As String = Thing.Value.Key
-                Dim isSuccess As Boolean = Thing.Value.Value
+                Dim newLayer As String = Item.Key.Value
+                Dim process As String = Item.Value.Key
+                Dim isSuccess As Boolean = Item.Value.Value
 
                 oHtmlWriter.TrBegin()
                 oHtmlWriter.RenderTd(oldLayer)
