@@ -141,7 +141,7 @@ Public Class FrontEndSignGUI
                                     ' 2 and 3 (zero-based) form the id. Example: block "A-B-M-10"
                                     ' with style index 2 gives "DS2-M-10".
                                     Dim NameSegs() As String = Name.Split("-")
-                                    Dim AdjIndex = "DS" & DS.Index & "-" & NameSegs(2) & "-" & NameSegs(3)
+                                    Dim DirectionalPartId = "DS" & DS.Index & "-" & NameSegs(2) & "-" & NameSegs(3)
 
                                     'This exclusion of M sizes for certain styles is to fix a kink in the original list - fix source
                                     If NameSegs(2) = "M" And (DS.Name = "Parking" Or DS.Name = "Tourist" Or DS.Name = "GoodsVehicle" Or DS.Name = "Pedestrian") Then
@@ -150,13 +150,13 @@ Public Class FrontEndSignGUI
                                         ' The order is fixed: step, minimum, maximum. The slider
                                         ' setup and the insert range check read Sizes(0), Sizes(1)
                                         ' and Sizes(2) with exactly those meanings.
-                                        Dim HeightString As New List(Of String)
-                                        HeightString.Add(DS.StepXHeight)
-                                        HeightString.Add(DS.MinXHeight)
-                                        HeightString.Add(DS.MaxXHeight)
+                                        Dim Heights As New List(Of String)
+                                        Heights.Add(DS.StepXHeight)
+                                        Heights.Add(DS.MinXHeight)
+                                        Heights.Add(DS.MaxXHeight)
                                         ' One entry is added per block for every style not skipped
                                         ' above, so each directional block appears once per style.
-                                        Dim DS_SignInfo As SignInfo = New SignInfo(AdjIndex, Name, acBlkTblRec.Comments & " (" & DS.Name & ")", HeightString, "sw", "Directional", DirectionalBaseFilePath.FullName, 1, Nothing, acBlkTblRec.BlockScaling = BlockScaling.Uniform, DS.Name)
+                                        Dim DS_SignInfo As SignInfo = New SignInfo(DirectionalPartId, Name, acBlkTblRec.Comments & " (" & DS.Name & ")", Heights, "sw", "Directional", DirectionalBaseFilePath.FullName, 1, Nothing, acBlkTblRec.BlockScaling = BlockScaling.Uniform, DS.Name)
                                         FullPartsListing.Add(DS_SignInfo)
                                     End If
                                 Next
@@ -313,9 +313,9 @@ Public Class FrontEndSignGUI
                             If IsNothing(correlatedSign) Then
                                 Debug.WriteLine("entry " & Name & " NOT FOUND")
                             Else
-                                Dim btr As BitmapSource = CMLContentSearchPreviews.
+                                Dim thumbnail As BitmapSource = CMLContentSearchPreviews.
                 GetBlockTRThumbnail(acBlkTblRec)
-                                Dim TBimage As System.Drawing.Image = ImageSourcetoGDI(btr)
+                                Dim TBimage As System.Drawing.Image = ImageSourcetoGDI(thumbnail)
                                 Dim pathstring As String = ImageLocation & "\" & Name & ".bmp"
                                 If File.Exists(pathstring) Then
                                     File.Delete(pathstring)
@@ -630,10 +630,10 @@ Public Class FrontEndSignGUI
                                     ' image, written once per matching entry.
                                     If name = SignInfo.PartId Then
                                         Dim imageFilePath As String = ImageLocation + "\" + name + ".bmp"
-                                        Dim btr As BitmapSource =
+                                        Dim thumbnail As BitmapSource =
                                       CMLContentSearchPreviews.GetBlockTRThumbnail(acBlkTblRec)
 
-                                        Dim TBimage As System.Drawing.Image = ImageSourcetoGDI(btr)
+                                        Dim TBimage As System.Drawing.Image = ImageSourcetoGDI(thumbnail)
 
                                         'Delete file if it already exists
                                         If File.Exists(imageFilePath) Then

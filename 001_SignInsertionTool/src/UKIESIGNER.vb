@@ -333,9 +333,9 @@ Public Module UKIESIGNER
         DirectionalBlockName = Nothing
         If SignInformation.PartId = SignInformation.BaseBlockName Then
             ' Directoinal Sign is part of original "containers" therefore the name change should apply accorindly to stand a chance next run to recognise announced block as previously inserted 
-            Dim NM As String() = Split(SignInformation.PartId, "-")
-            Dim I As Integer = DirectionalStyles.FindIndex(Function(item) item.Name = SignInformation.DirectionalStyle)
-            DirectionalBlockName = "DS" & DirectionalStyles(I).Index & "-" & NM(2) & "-" & NM(3)
+            Dim NameParts As String() = Split(SignInformation.PartId, "-")
+            Dim StyleIndex As Integer = DirectionalStyles.FindIndex(Function(item) item.Name = SignInformation.DirectionalStyle)
+            DirectionalBlockName = "DS" & DirectionalStyles(StyleIndex).Index & "-" & NameParts(2) & "-" & NameParts(3)
         Else
             ' custom made Directional signs have typically an B-FRM or As shown in the Base Block Name
             DirectionalBlockName = SignInformation.PartId
@@ -707,7 +707,7 @@ Public Module UKIESIGNER
                                     Dim tempEvalGraph As Autodesk.AutoCAD.Internal.DatabaseServices.EvalGraph = DirectCast(AcadTrans.GetObject(BaseID, OpenMode.ForRead), Autodesk.AutoCAD.Internal.DatabaseServices.EvalGraph)
                                     Dim NodeIndices As Integer() = tempEvalGraph.GetAllNodes()
                                     For Each Index As Integer In NodeIndices
-                                        Dim uIndex As UInteger = CType(Convert.ToUInt64(Index), UInteger)
+                                        Dim uIndex As UInteger = CUInt(Index)
                                         Dim gNode As DBObject = tempEvalGraph.GetNode(uIndex, OpenMode.ForRead, AcadTrans)
                                         Debug.WriteLine("333")
                                     Next
@@ -759,8 +759,8 @@ Public Module UKIESIGNER
 
             '--------------------------Comment on FullName vs basename section of documentation---------------------
             Finally
-            Autodesk.AutoCAD.ApplicationServices.Core.Application.SetSystemVariable("attreq", CType(CurrentAttreq, Short))
-            Autodesk.AutoCAD.ApplicationServices.Core.Application.SetSystemVariable("cmdecho", CType(CurrentCmdecho, Short))
+            Autodesk.AutoCAD.ApplicationServices.Core.Application.SetSystemVariable("attreq", CurrentAttreq)
+            Autodesk.AutoCAD.ApplicationServices.Core.Application.SetSystemVariable("cmdecho", CurrentCmdecho)
             End Try
 
             ' -INSERTCONTENT leaves both a definition and a reference, and only the definition is
@@ -811,7 +811,6 @@ Public Module UKIESIGNER
             Dim db As Database = CurrentlyOpenDrawing.Database()
                 Using AcadTrans As Transaction = CurrentlyOpenDrawing.TransactionManager.StartTransaction()
                     Using blkTbl As BlockTable = AcadTrans.GetObject(db.BlockTableId, OpenMode.ForRead)
-                        Dim isFound As Boolean = False
                         For Each blkId As ObjectId In blkTbl
                             Using Block As BlockTableRecord = AcadTrans.GetObject(blkId, OpenMode.ForRead)
                                 If Block.Name = BlockName Then
@@ -868,7 +867,6 @@ Public Module UKIESIGNER
         Dim db As Database = CurrentlyOpenDrawing.Database()
             Using AcadTrans As Transaction = db.TransactionManager.StartTransaction()
                 Dim blkTbl As BlockTable = AcadTrans.GetObject(db.BlockTableId, OpenMode.ForRead)
-                Dim isFound As Boolean = False
                 For Each blkId As ObjectId In blkTbl
                     Dim blk As BlockTableRecord = AcadTrans.GetObject(blkId, OpenMode.ForRead)
                     If blk.Name = SignInformation.PartId Then
@@ -909,8 +907,8 @@ Public Module UKIESIGNER
         sourceDb.ReadDwgFile(SourceDrawing, FileShare.Read, True, "")
         Using AcadTrans As Transaction = sourceDbTrMgr.StartTransaction()
         Using targetTrans As Transaction = targetDbTrMgr.StartTransaction()
-        Dim BTR As BlockTable = sourceDb.BlockTableId.GetObject(OpenMode.ForRead)
-        Dim SDTR As BlockTableRecord = AcadTrans.GetObject(BTR(BlockTableRecord.ModelSpace), OpenMode.ForRead)
+        Dim sourceBlkTbl As BlockTable = sourceDb.BlockTableId.GetObject(OpenMode.ForRead)
+        Dim sourceModelSpace As BlockTableRecord = AcadTrans.GetObject(sourceBlkTbl(BlockTableRecord.ModelSpace), OpenMode.ForRead)
         Dim acBlkTbl As BlockTable = DirectCast(targetDb.BlockTableId.GetObject(OpenMode.ForWrite), BlockTable)
         Dim acBlkTblRec As BlockTableRecord = DirectCast(acBlkTbl(BlockTableRecord.ModelSpace).GetObject(OpenMode.ForWrite), BlockTableRecord)
 
@@ -918,15 +916,15 @@ Public Module UKIESIGNER
         Dim idCol As New ObjectIdCollection
         Dim entSrc As Entity = Nothing
 
-        For Each id As ObjectId In SDTR
+        For Each id As ObjectId In sourceModelSpace
             entSrc = DirectCast(AcadTrans.GetObject(id, OpenMode.ForRead), Entity)
             If entSrc.Layer = LayerName Then
 
                 ' Associated boundary objects are copied with a hatch so its associativity
                 ' survives the copy.
                 If entSrc.GetType.Name = "Hatch" Then
-                    Dim tmphid As Hatch = entSrc
-                    Dim col As ObjectIdCollection = tmphid.GetAssociatedObjectIds
+                    Dim sourceHatch As Hatch = entSrc
+                    Dim col As ObjectIdCollection = sourceHatch.GetAssociatedObjectIds
                     For i As Integer = 0 To col.Count - 1
                         idCol.Add(col.Item(i))
                     Next
