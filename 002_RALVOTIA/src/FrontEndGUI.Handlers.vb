@@ -153,7 +153,7 @@ Partial Public Class FrontEndGUI
 
         ' Selects all objects on the screen
         Dim acSSPrompt As Autodesk.AutoCAD.EditorInput.PromptSelectionResult = acDocEd.SelectAll
-        Dim tmThing As Autodesk.AutoCAD.DatabaseServices.DBObject
+        Dim acObject As Autodesk.AutoCAD.DatabaseServices.DBObject
 
 
 
@@ -169,9 +169,9 @@ Partial Public Class FrontEndGUI
 
                 ' Will loop through and ONLY return ENTITIES, that is what is important'
                 For Each accObjectId As Autodesk.AutoCAD.DatabaseServices.ObjectId In acSSet.GetObjectIds
-                    tmThing = acTrans.GetObject(accObjectId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
-                    Dim tmLayer As String = CType(tmThing, Autodesk.AutoCAD.DatabaseServices.Entity).Layer
-                    acDocEd.WriteMessage(tmThing.GetType().ToString() + " - " + "Layer '" + tmLayer + "'" + vbCrLf)
+                    acObject = acTrans.GetObject(accObjectId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
+                    Dim acLayerName As String = CType(acObject, Autodesk.AutoCAD.DatabaseServices.Entity).Layer
+                    acDocEd.WriteMessage(acObject.GetType().ToString() + " - " + "Layer '" + acLayerName + "'" + vbCrLf)
                 Next
 
                 ' Commit only when the selection succeeded. Otherwise the transaction is disposed
